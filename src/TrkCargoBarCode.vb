@@ -1,0 +1,10 @@
+Imports System.Data.SqlClient
+
+Imports Fennoza
+
+''' <summary>
+''' Adds no members of its own; all behaviour comes from the base class.
+''' </summary>
+Public Class TrkCargoBarCode
+Inherits AWTruckBase.TrkCargoBarCode
+End Class
