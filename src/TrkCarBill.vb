@@ -283,7 +283,8 @@ Partial Public Class TrkCarBill
 
                 ' Take StockItemInQty 10, InWT 500 and InVol 2. dWT 100 with dQty -1 gives dQty 2.
                 ' dQty 2 with dWT -1 gives dWT 100, and dVol -1 gives 0.4. If dQty and dWT are
-                ' both negative, the derived quantity is negative and becomes 0 on the next line.
+                ' both negative, the whole quantity still in stock is stowed.
+                If dQty < 0 And dWT < 0 Then dQty = obj.StockItemInQty - obj.StockItemOutQty
                 If dQty < 0 Then dQty = obj.StockItemInQty * dWT / obj.StockItemInWT
                 If dQty < 0 Then dQty = 0
                 ' Weight and volume are derived only when StockItemInQty is above zero. Otherwise
@@ -401,8 +402,8 @@ Partial Public Class TrkCarBill
         objT.SetService(Me.G_objService)
 
         Dim lRetTrkCarBillID As Integer = SubMakeCarStockItem(lMyTrkCarBillID, lMyTrkStockItemID, dQty, dWT, dVol)
-        ' Only a returned ID above 1 counts as success. Both -1 and a bill ID of 1 return False.
-        If lRetTrkCarBillID > 1 Then
+        ' A returned bill ID of 1 or more counts as success; -1 returns False.
+        If lRetTrkCarBillID >= 1 Then
             ' A negative dQty is logged as whole-quantity stowage, and any other value as partial.
             Call G_MakeLogTMS(Me.G_objService, SysLogType.Log_TMS_CarBill, "库存货物配载," & IIf(dQty < 0, "全部数量配载  ", "部分数量配载  ") & "件=" & dQty, SubGetStockItemOBLID(Me.G_objService, lMyTrkStockItemID), lMyTrkCarBillID, -1, -1)
             Return True

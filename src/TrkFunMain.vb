@@ -37,9 +37,9 @@ Public Class TrkFunMain
 
         Dim objAddress As New AWSvcMain.TsObjAddress
         objAddress.SetService(G_objService)
-        Dim objBill As AWSvcMain.SvcCBWholeBill
-        ' CType throws InvalidCastException unless oOrderBill is a SvcCBWholeBill.
-        objBill = CType(oOrderBill, AWSvcMain.SvcCBWholeBill)
+        Dim objBill As TrkCBWholeBill
+        ' CType throws InvalidCastException unless oOrderBill is a TrkCBWholeBill.
+        objBill = CType(oOrderBill, TrkCBWholeBill)
         ' When the address does not load, the bill is left unchanged and True is still returned,
         ' so callers cannot tell a load failure from success.
         If Not objAddress.LoadFromDB(CInt(G_objService.SB_MyVal(strAddressID))) Then
@@ -60,8 +60,8 @@ Public Class TrkFunMain
 
         Dim objAddress As New AWSvcMain.TsObjAddress
         objAddress.SetService(G_objService)
-        Dim objBill As AWSvcMain.SvcCBWholeBill
-        objBill = CType(oOrderBill, AWSvcMain.SvcCBWholeBill)
+        Dim objBill As TrkCBWholeBill
+        objBill = CType(oOrderBill, TrkCBWholeBill)
         If Not objAddress.LoadFromDB(CInt(G_objService.SB_MyVal(strAddressID))) Then
             Return True
         End If

@@ -11,7 +11,7 @@ Imports Fennoza.AWFMSMainBase
 ''' earlier steps happened, but it never moves an order backwards.
 ''' </summary>
 Public Class TrkOrderBill
-    Inherits Fennoza.AWSvcMain.SvcCBWholeBill
+    Inherits TrkCBWholeBill
 
 
     ''' <summary>

@@ -144,18 +144,19 @@ Public Class TrkTransItem
             strSql &= " Order By StockDtlInOutType"
             Me.G_objService.Sys_WriteDebug("", strSql)
             Dim rsMyStockDtl As ADODB.Recordset = Me.G_objService.DB_ExecSelectSQL(strSql)
-            ' Rows with StockDtlInOutType 1 add to the arrived totals. Every other type adds to
-            ' the item and bad totals. For example, type-0 rows with quantities 10 and 5 plus a
-            ' type-1 row with 8 give TransItemQty 15 and TransArriQty 8.
+            ' Rows with StockDtlInOutType 0 (the arrival stock-in) add to the arrived and bad
+            ' totals. Every other type (the stowage out of stock) adds to the item totals. For
+            ' example, type-1 rows with quantities 10 and 5 plus a type-0 row with 8 give
+            ' TransItemQty 15 and TransArriQty 8.
             While Not rsMyStockDtl.EOF
-                If Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlInOutType").Value) = 1 Then
-                    dArrQty += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlQty").Value)
-                    dArrWT += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlWT").Value)
-                    dArrVol += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlVol").Value)
-                Else
+                If Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlInOutType").Value) <> 0 Then
                     dItemQty += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlQty").Value)
                     dItemWT += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlWT").Value)
                     dItemVol += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlVol").Value)
+                Else
+                    dArrQty += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlQty").Value)
+                    dArrWT += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlWT").Value)
+                    dArrVol += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlVol").Value)
 
                     dItemBadQty += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlBadQty").Value)
                     dItemBadWT += Me.G_objService.SB_MyVal(rsMyStockDtl.Fields("StockDtlBadWT").Value)

@@ -34,8 +34,8 @@ Public Class SysServerTests
     <Fact>
     Public Sub DisplayNameFallsBackToTheNumber()
         Dim objSvc = NewServer()
-        Assert.Equal("确认签收", objSvc.CO_ConvertToString(SysConst.AllConstants.SystemValues, 200))
-        Assert.Equal("77", objSvc.CO_ConvertToString(SysConst.AllConstants.SystemValues, 77))
+        Assert.Equal("确认签收", objSvc.CO_ConvertToString(AWSysBase.SysConst.AllConstants.SystemValues, 200))
+        Assert.Equal("77", objSvc.CO_ConvertToString(AWSysBase.SysConst.AllConstants.SystemValues, 77))
     End Sub
 
     <Fact>

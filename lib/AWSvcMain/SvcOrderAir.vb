@@ -1,0 +1,38 @@
+''' <summary>The air freight part of an order: a row of SvcOrderAir.</summary>
+Public Class SvcOrderAir
+    Inherits AWSysBase.SysBaseCargo
+
+    Private lOrderAirID As Integer
+
+    Public Sub New()
+        ClearData()
+    End Sub
+
+    Public ReadOnly Property OrderAirID() As Integer
+        Get
+            Return lOrderAirID
+        End Get
+    End Property
+
+    ''' <summary>-1 reloads the key held; when no row loads, the object is cleared and False returned.</summary>
+    Public Function LoadFromDB(Optional ByVal lKey As Integer = -1) As Boolean
+        If lKey < 0 Then lKey = lOrderAirID
+        Dim rsTmp As ADODB.Recordset = DB_LoadRow("SvcOrderAir", "OrderAirID", lKey)
+        If rsTmp Is Nothing Then ClearData() : Return False
+        lOrderAirID = lKey
+        ObjStatus = AWSysBase.SysConst.SysObjStatusConstants.SYS_OBJ_STATUS_CLEAN
+        Return True
+    End Function
+
+    ''' <summary>Inserts a NEW row (the key is set), updates a DIRTY one, writes nothing for a CLEAN one.</summary>
+    Public Function SaveToDB() As Boolean
+        ' The row holds only its key: a new one is inserted with a NULL key, which the database assigns.
+        Return DB_SaveRow("SvcOrderAir", "OrderAirID", lOrderAirID, New String() {"OrderAirID"},
+            New Object() {If(lOrderAirID < 0, Nothing, CObj(lOrderAirID))})
+    End Function
+
+    Public Sub ClearData(Optional ByVal bCopy As Boolean = False)
+        ObjStatus = AWSysBase.SysConst.SysObjStatusConstants.SYS_OBJ_STATUS_NEW
+        lOrderAirID = -1
+    End Sub
+End Class
