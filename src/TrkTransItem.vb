@@ -98,7 +98,7 @@ Public Class TrkTransItem
             End While
 
             If MyBase.Delete(lMyTrkTransItemID) = True Then
-                If lMyTransBillID > 1 Then
+                If lMyTransBillID >= 1 Then
                     Dim cMyTrkTransBill As New TrkTransBill()
                     cMyTrkTransBill.SetService(Me.G_objService)
                     cMyTrkTransBill.MakeTotal(lMyTransBillID)
