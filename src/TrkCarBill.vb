@@ -748,8 +748,8 @@ Partial Public Class TrkCarBill
         Dim strTmpA As String = ""
         For i = 1 To G_objService.SB_SeperateGetCount(strTrkStockIDs, ",")
             Dim lTrkStockID As Integer = G_objService.SB_MyVal(G_objService.SB_SeperateGetItem(strTrkStockIDs, i, ","))
-            ' IDs of 1 or less are dropped instead of failing the call.
-            If lTrkStockID > 1 Then
+            ' IDs below 1 are dropped instead of failing the call.
+            If lTrkStockID >= 1 Then
                 strTmpA = strTmpA & " Or  TrkStock.TrkStockID=" & lTrkStockID
             End If
         Next
@@ -815,7 +815,7 @@ Partial Public Class TrkCarBill
         Dim strTmpA As String = ""
         For i = 1 To G_objService.SB_SeperateGetCount(strTrkStockItemIDs, ",")
             Dim lTrkStockItemID As Integer = G_objService.SB_MyVal(G_objService.SB_SeperateGetItem(strTrkStockItemIDs, i, ","))
-            If lTrkStockItemID > 1 Then
+            If lTrkStockItemID >= 1 Then
                 ' Here " Or " is exactly the 4 characters that Right strips below.
                 strTmpA = strTmpA & " Or TrkStockItem.TrkStockItemID=" & lTrkStockItemID
             End If
@@ -858,7 +858,7 @@ Partial Public Class TrkCarBill
         Dim dVol As Decimal
         For i = 1 To G_objService.SB_SeperateGetCount(strTrkStockItemIDs, ",")
             Dim lTrkStockItemID As Integer = G_objService.SB_MyVal(G_objService.SB_SeperateGetItem(strTrkStockItemIDs, i, ","))
-            If lTrkStockItemID > 1 Then
+            If lTrkStockItemID >= 1 Then
                 dQty = G_objService.SB_MyVal(G_objService.SB_SeperateGetItem(strQtys, i, ","))
                 dWT = G_objService.SB_MyVal(G_objService.SB_SeperateGetItem(strWTs, i, ","))
                 ' A zero weight or volume becomes -1, so it is derived from the quantity in
