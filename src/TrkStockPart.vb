@@ -45,7 +45,10 @@ Partial Public Class TrkStock
             ErrorMessage = objTrkStockDtl.ErrorMessage
             Return False
         End If
-        Return SubMakeStkInCargoItem(strMySiteNo, lMyStockType, objTrkStockItem.TrkCargoItemID, dQty, dWT, dVol, objTrkStockDtl.TrkStockDetailID)
+        If SubMakeStkInCargoItem(strMySiteNo, lMyStockType, objTrkStockItem.TrkCargoItemID, dQty, dWT, dVol, objTrkStockDtl.TrkStockDetailID) = True Then Return True
+        ' A refused stock-in takes its out-detail back, so nothing leaves the old site.
+        objTrkStockDtl.Delete(objTrkStockDtl.TrkStockDetailID)
+        Return False
     End Function
 
 End Class

@@ -152,9 +152,10 @@ Public Class SysServer
         Return Trim(CStr(v))
     End Function
 
-    ''' <summary>A value made safe for a quoted SQL literal.</summary>
+    ''' <summary>A value made safe for a quoted SQL literal: quotes doubled, nothing trimmed.</summary>
     Public Function SB_FormatSQLString(ByVal v As Object) As String
-        Return Replace(SB_MyTrim(v), "'", "''")
+        If v Is Nothing OrElse IsDBNull(v) Then Return ""
+        Return CStr(v).Replace("'", "''")
     End Function
 
     ''' <summary>One more than the largest strField of strTable under strAddWhere; strDefault when none.</summary>
