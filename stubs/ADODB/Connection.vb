@@ -5,28 +5,16 @@ Imports Microsoft.Data.Sqlite
 
 Public Class Connection
     Private oConn As SqliteConnection
-    Private lRecordsAffected As Integer
 
     Public Sub Open(ByVal ConnectionString As String)
         oConn = New SqliteConnection(ConnectionString)
         oConn.Open()
     End Sub
 
-    Public Sub Close()
-        If oConn IsNot Nothing Then oConn.Close() : oConn = Nothing
-    End Sub
-
-    ''' <summary>1 while open, 0 when closed (adStateOpen, adStateClosed).</summary>
+    ''' <summary>1 while open, 0 otherwise (adStateOpen, adStateClosed).</summary>
     Public ReadOnly Property State() As Integer
         Get
             Return If(oConn IsNot Nothing AndAlso oConn.State = ConnectionState.Open, 1, 0)
-        End Get
-    End Property
-
-    ''' <summary>Rows changed by the last Execute.</summary>
-    Public ReadOnly Property RecordsAffected() As Integer
-        Get
-            Return lRecordsAffected
         End Get
     End Property
 
@@ -57,7 +45,6 @@ Public Class Connection
                         End While
                     End If
                 Loop While oReader.NextResult()
-                lRecordsAffected = oReader.RecordsAffected
             End Using
         End Using
         Return oRs

@@ -1,7 +1,6 @@
 ' Stand-in for ADODB and SQL Server: a Recordset holds the whole result in memory, read from SQLite
 ' through Connection, so MoveFirst and RecordCount work as with a static client-side cursor.
 Public Enum CursorTypeEnum
-    adOpenForwardOnly = 0
     adOpenStatic = 3
 End Enum
 
