@@ -11,7 +11,8 @@ Partial Public Class TrkCBWholeBill
     End Sub
 
     ''' <summary>
-    ''' Saves every part of a newly inserted order and stores their keys in the order bill.
+    ''' Saves every part of a newly inserted order and stores their keys in the order bill, and gives
+    ''' the order its own SvcOrderOperate row, which the status steps stamp through OrderOperateID.
     ''' </summary>
     Private Sub AfterSaveNew()
         For Each objPart As Object In Parts()
@@ -34,6 +35,8 @@ Partial Public Class TrkCBWholeBill
         Me.objOrderBill.HBillID = Me.objHBill.HBillID
         Me.objOrderBill.TruckBillID = Me.objTruck.TruckBillID
         Me.objOrderBill.SaveToDB(-1)
+        Dim lOperateID As Integer = G_objService.DB_GetInsertID("Insert Into SvcOrderOperate Default Values", False)
+        G_objService.DB_ExecUpdateSQL("Update SvcOrderBill Set OrderOperateID=@p0 Where OrderBillID=@p1", False, New Object() {lOperateID, Me.objOrderBill.OrderBillID})
     End Sub
 
     Private Function Parts() As AWSysBase.SysBaseCargo()

@@ -3,14 +3,15 @@ Imports Status = Fennoza.AWSysBase.SysConst.SysObjStatusConstants
 
 ''' <summary>The order jobs O1-O6: TrkOrderBill, TrkCBWholeBill, TrkFunMain and SvcOrderNode as a caller runs them.</summary>
 Public Class OrderJobsTests
-    ''' <summary>An order row with its shipper, stock and operate rows and one cargo item of 10 pieces.</summary>
+    ''' <summary>An order saved through TrkOrderBill.SaveToDB, with a shipper number, two columns and one cargo item of 10 pieces.</summary>
     Private Shared Function NewOrder(ByVal svc As SysServer, Optional ByVal strShipperNo As String = "C001", Optional ByVal bCargo As Boolean = True,
                                      Optional ByVal strCusAgentNo As String = "", Optional ByVal lSingleType As Integer = 0) As Integer
-        Exec(svc, "Insert Into SvcOrderShipper (ShipperNo) Values ('" & strShipperNo & "'); Insert Into SvcOrderStock Default Values; Insert Into SvcOrderOperate Default Values")
-        Dim lPart As Integer = CInt(Scalar(svc, "Select Max(OrderShipperID) From SvcOrderShipper"))
-        Exec(svc, "Insert Into SvcOrderBill (OrderBillCode, OrderShipperID, OrderStockID, OrderOperateID, CusAgentNo, SingleType) Values ('B" & lPart & "'," &
-             lPart & "," & lPart & "," & lPart & ",'" & strCusAgentNo & "'," & lSingleType & ")")
-        Dim lID As Integer = CInt(Scalar(svc, "Select Max(OrderBillID) From SvcOrderBill"))
+        Dim o As New TrkOrderBill
+        o.SetService(svc)
+        Assert.True(o.SaveToDB(), o.ErrorMessage)
+        Dim lID As Integer = o.Obj_OrderBill.OrderBillID
+        Exec(svc, "Update SvcOrderShipper Set ShipperNo='" & strShipperNo & "' Where OrderShipperID=" & o.Obj_OrderBill.OrderShipperID &
+             "; Update SvcOrderBill Set CusAgentNo='" & strCusAgentNo & "', SingleType=" & lSingleType & " Where OrderBillID=" & lID)
         If bCargo Then Exec(svc, "Insert Into TrkCargoItem (OrderBillID, CargoItemQty, CargoItemWT, CargoItemVol) Values (" & lID & ", 10, 500, 2)")
         Return lID
     End Function
@@ -53,6 +54,8 @@ Public Class OrderJobsTests
             Dim strKey As String = strCols(strCols.Length - 1)
             Assert.Equal(1.0, Num(svc, "Select Count(*) From " & strTab & " Where " & strKey & "=(Select " & strCols(0) & strWhere & ")"))
         Next
+        ' Its own operate row, which the status steps stamp.
+        Assert.Equal(1.0, Num(svc, "Select Count(*) From SvcOrderOperate Where OrderOperateID=(Select OrderOperateID" & strWhere & ")"))
         ' The two default stock slots.
         Assert.Equal("-1/PRE/10,1000/RCV/13", Str(svc, "Select group_concat(StockSiteIdx||'/'||StockSiteNo||'/'||StockSiteType, ',') From (Select * From TrkStock Where OrderBillID=" & lID & " Order By StockSiteIdx)"))
 
@@ -62,6 +65,7 @@ Public Class OrderJobsTests
         o2.Obj_OrderBill.OrderBillCode = "MY-1"
         Assert.True(o2.SaveToDB(), o2.ErrorMessage)
         Assert.Equal("MY-1", Str(svc, "Select OrderBillCode From SvcOrderBill Where OrderBillID=" & o2.Obj_OrderBill.OrderBillID))
+        Assert.Equal("1,2", Str(svc, "Select group_concat(OrderOperateID, ',') From (Select OrderOperateID From SvcOrderBill Order By OrderBillID)"))
     End Sub
 
     <Fact>
@@ -128,7 +132,7 @@ Public Class OrderJobsTests
             If lOP(i) > 0 Then Exec(svc, "Update SvcOrderOperate Set OP" & lOP(i) & "Flag=0")
             Assert.True(steps(i)(), "step " & i & ": " & o.ErrorMessage)
             Assert.Equal(lStatus(i), CInt(Num(svc, "Select StatusOrderBillType From SvcOrderBill Where OrderBillID=" & lID)))
-            If lOP(i) > 0 Then Assert.Equal("1/P01", Str(svc, "Select OP" & lOP(i) & "Flag||'/'||OP" & lOP(i) & "PersonNo From SvcOrderOperate"))
+            If lOP(i) > 0 Then Assert.Equal("1/P01", Str(svc, "Select OP" & lOP(i) & "Flag||'/'||OP" & lOP(i) & "PersonNo From SvcOrderOperate Where OrderOperateID=(Select OrderOperateID From SvcOrderBill Where OrderBillID=" & lID & ")"))
             ' Run again, the step is refused at its limit.
             Assert.False(steps(i)(), "step " & i)
             Assert.StartsWith("当前状态为", o.ErrorMessage)

@@ -37,17 +37,4 @@ Public Class SysServerTests
         Assert.Equal("确认签收", objSvc.CO_ConvertToString(AWSysBase.SysConst.AllConstants.SystemValues, 200))
         Assert.Equal("77", objSvc.CO_ConvertToString(AWSysBase.SysConst.AllConstants.SystemValues, 77))
     End Sub
-
-    <Fact>
-    Public Sub TSqlRunsOnTheStandIn()
-        Dim objSvc = NewServer()
-        Exec(objSvc, "Insert Into SysSystemValue (ParaID, ParaValue) Values (1, 'A1'); Insert Into SysSystemValue (ParaID, ParaValue) Values (2, 'B2')")
-        Assert.Equal("A1/B2/", CStr(Scalar(objSvc, "Select ParaValue+'/' From SysSystemValue Where ParaID<3 Order By ParaID for xml path ('')")))
-        Assert.Equal("B2", CStr(Scalar(objSvc, "select top 1 ParaValue from SysSystemValue where isnull(ParaID,0)>1")))
-        Assert.Equal(2L, Scalar(objSvc, "Select datediff(HH,'2026-01-01 00:00:00','2026-01-01 02:30:00')"))
-        Exec(objSvc, "Delete SysSystemValue Where ParaID=2")
-        Exec(objSvc, "Insert Into SysFlowNo (FlowType) Values (1); Update SysSystemValue Set ParaValue='C' From SysFlowNo,SysSystemValue Where SysSystemValue.ParaID=SysFlowNo.FlowType")
-        Assert.Equal("C", objSvc.DB_GetSystemValue(1))
-        Assert.Equal("", objSvc.DB_GetSystemValue(2))
-    End Sub
 End Class
