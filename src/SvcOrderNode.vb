@@ -38,8 +38,8 @@ Public Class SvcOrderNode
         If rsTemp.RecordCount > 0 Then
             lNodeID = CInt(G_objService.SB_MyVal(rsTemp("OrderNodeID").Value))
         Else
-            ' If the insert fails, lNodeID stays -1 and the update below matches no row.
-            If Me.SaveToDB() = True Then lNodeID = OrderNodeID
+            ' If the insert fails, nothing is updated and False is returned.
+            If Me.SaveToDB() = True Then lNodeID = OrderNodeID Else Return False
         End If
 
         '更新实际到达时间
@@ -62,12 +62,13 @@ Public Class SvcOrderNode
             strSQL = strSQL & vbCrLf & "Where"
             strSQL = strSQL & vbCrLf & "    OrderNodeID =" & lNodeID
 
-            ' False is returned only when the update call itself reports failure.
+            ' False is returned when the update call reports failure or throws.
             If G_objService.DB_ExecUpdateSQL(strSQL, False) = False Then
                 Return False
             End If
         Catch ex As Exception
             ErrorMessage = "节点保存异常，" & ex.Message
+            Return False
         End Try
 
         Return True

@@ -349,7 +349,7 @@ Partial Public Class TrkCarBill
 
         ' Puts one stock item on an existing car bill. Returns False with ErrorMessage set in any
         ' of these cases: the item has nothing left in stock, its order has another OBLInnerType,
-        ' its stock is at a CrossDoor site, or the bill has reached status 35.
+        ' its stock is at a CrossDoor site, the bill is not found, or the bill has reached status 35.
         If lMyTrkCarBillID < 1 Then
             ErrorMessage = "TrkCarBillID不能为空！"
             Return False
@@ -385,6 +385,10 @@ Partial Public Class TrkCarBill
         Dim dt_Bill As DataTable = Nothing
         strSQL = "select CarBillStatus from TrkCarBill where TrkCarBillID=" & lMyTrkCarBillID
         dt_Bill = G_objService.DB_ExecSelectSQLTable(strSQL, False)
+        If dt_Bill.Rows.Count = 0 Then
+            ErrorMessage = "TrkCarBillID错误！"
+            Return False
+        End If
         Dim dStatus As Double
         dStatus = G_objService.SB_MyVal(dt_Bill.Rows(0)("CarBillStatus"))
         ' From status 35 upward no more stowage is accepted. MakeStatusDepart uses the same limit.
@@ -645,13 +649,14 @@ Partial Public Class TrkCarBill
 
             Dim dt_Bill As DataTable = Nothing
             strSQL = ""
-            strSQL = " select count(distinct TrkTrace.OrderBillID) as num"
+            ' num counts the bill's orders that have no trace with CurrCBLStatus above 500.
+            strSQL = " select count(distinct TrkTransBill.OrderBillID)-count(distinct TrkTrace.OrderBillID) as num"
             strSQL += " from TrkTransBill"
-            strSQL += " inner join TrkTrace on TrkTrace.OrderBillID=TrkTransBill.OrderBillID "
-            strSQL += " where TrkTransBill.TrkCarBillID=" & lMyTrkCarBillID
+            strSQL += " left join TrkTrace on TrkTrace.OrderBillID=TrkTransBill.OrderBillID "
             strSQL += " and CurrCBLStatus>500"
+            strSQL += " where TrkTransBill.TrkCarBillID=" & lMyTrkCarBillID
             dt_Bill = G_objService.DB_ExecSelectSQLTable(strSQL, False)
-            If dt_Bill.Rows.Count < 1 Then
+            If dt_Bill.Rows.Count < 1 OrElse G_objService.SB_MyVal(dt_Bill.Rows(0)("num")) > 0 Then
                 ErrorMessage = "运单下存在无行程跟踪信息的订单，不可操作!"
                 Return False
             End If
@@ -1090,7 +1095,7 @@ Partial Public Class TrkCarBill
         Dim strSQL As String
         Dim strSQL2 As String
 
-        strSQL = "select OrderBillID from TrkStock where  TrkStock.TrkStockID=" & lMyTrkStockItemID
+        strSQL = "select OrderBillID from TrkStock,TrkStockItem where TrkStock.TrkStockID=TrkStockItem.TrkStockID And TrkStockItem.TrkStockItemID=" & lMyTrkStockItemID
 
         rsB = G_objService.DB_ExecSelectSQL(strSQL, False)
         If rsB.EOF Then
@@ -1359,7 +1364,7 @@ Partial Public Class TrkCarBill
                 strSQL += vbCrLf & "   And MTFeeGroup.FeeGroupNo='" & Replace(strFeeGroupNo, "'", "''") & "'"
             Else
                 strSQL += vbCrLf & vbTab & "And MTFeeGroup.LinerNo='" & Replace(strLinerNo, "'", "''") & "' And MTFeeGroup.CustomerNo='" & Replace(strCustomerNo, "'", "''") & "'"
-                strSQL += vbCrLf & "    And MTFeeGroup.InnerType=" & lReceiptType & " And TsInputFee.FeeGroupNo='" & Replace(OPNote, "'", "''") & "'"
+                strSQL += vbCrLf & "    And MTFeeGroup.InnerType=" & lReceiptType
             End If
             ' A bracket matches when StkFromDayCount < weight <= StkToDayCount. A weight equal to
             ' a bracket's StkFromDayCount does not match that bracket.
@@ -1464,8 +1469,9 @@ Partial Public Class TrkCarBill
                                     fee.Obj_Acc.TaxRateType = iTaxAmount
                                     ' With TaxRateType 1060, a share of 106.00 gives
                                     ' TotalTaxAmount 100.00 and TaxAmount 6.00.
-                                    fee.Obj_Acc.TotalTaxAmount = fee.Obj_Acc.TotalFeeAmount / (fee.Obj_Acc.TaxRateType / 1000)
-                                    If fee.Obj_Acc.TaxRateType >= 0 Then
+                                    ' A TaxRateType of 0 leaves both tax fields at 0.
+                                    If fee.Obj_Acc.TaxRateType > 0 Then fee.Obj_Acc.TotalTaxAmount = fee.Obj_Acc.TotalFeeAmount / (fee.Obj_Acc.TaxRateType / 1000)
+                                    If fee.Obj_Acc.TaxRateType > 0 Then
                                         fee.Obj_Acc.TaxAmount = fee.Obj_Acc.TotalFeeAmount - fee.Obj_Acc.TotalTaxAmount
                                     End If
                                     fee.Obj_Acc.ConfirmDate = Now()
@@ -1640,7 +1646,7 @@ Partial Public Class TrkCarBill
                     Dim dt_Order As DataTable = Nothing
                     ' The same change is then applied to matching fees on the bill's own order.
                     strSQL = "Select"
-                    strSQL += vbCrLf & vbTab & "SvcOrderFee.OrderFeeID"
+                    strSQL += vbCrLf & vbTab & "SvcOrderFee.OrderFeeID,SvcAccount.AccountID"
                     strSQL += vbCrLf & "From "
                     strSQL += vbCrLf & vbTab & "TrkCarBill Inner Join SvcOrderBill On TrkCarBill.OrderBillID=SvcOrderBill.OrderBillID"
                     strSQL += vbCrLf & vbTab & "Inner Join SvcOrderFee On SvcOrderBill.OrderBillID=SvcOrderFee.OrderBillID"
@@ -1854,7 +1860,8 @@ Partial Public Class TrkCarBill
     End Function
     ''' <summary>
     ''' With lMyType 0, closing first requires payable fee records. The bill must then be at status
-    ''' 200, and the final change to 215 is made by TrkCarBill_Status.MakeCarStowage.
+    ''' 200 (a bill at 220 is set to 200 first), and the final change to 215 is made by
+    ''' TrkCarBill_Status.MakeCarStowage.
     ''' </summary>
     Public Function SubCarBillClose(ByVal lTrkCarBillID As Integer, ByVal lMyType As Integer) As Boolean
         '运单完成先判断收费模块，再费用模块，最后状态修改
@@ -1867,11 +1874,12 @@ Partial Public Class TrkCarBill
         Dim strSQL As String
         If LoadFromDB(lTrkCarBillID) = True Then
             If Me.CarBillStatus = 220 Then '此处装载在transit中，修改为签收
-                strSQL = "update TrkCarBill set CarBillStatus=215 where TrkCarBillID=" & lTrkCarBillID
+                strSQL = "update TrkCarBill set CarBillStatus=200 where TrkCarBillID=" & lTrkCarBillID
                 If Not G_objService.DB_ExecUpdateSQL(strSQL, False) Then
                     ErrorMessage = "运输完成失败！"
                     Return False
                 End If
+                Me.CarBillStatus = 200
             End If
             If Not Me.CarBillStatus = 200 Then
                 ErrorMessage = "当前状态不为签收，不能修改为已完成"

@@ -92,7 +92,8 @@ Public Class TrkCarBill_Status
                     Exit Function
                 End If
             End If
-            MakeCarStowage = True
+            Me.ErrorMessage = "数据装载失败！"
+            MakeCarStowage = False
         Catch ex As Exception
             Me.ErrorMessage = "数据异常，异常信息：" & ex.Message
             MakeCarStowage = False
@@ -436,10 +437,8 @@ Public Class TrkCarBill_Status
                             ElseIf Me.CarBillType = 1 Then
                                 If Me.CarBillOpType = 2 Then
                                     strTraceAddress = rs.Rows(i).Item("DestCityNameC") & "短驳送货发车"
-                                    lStrokeType = 2
                                 Else
                                     strTraceAddress = rs.Rows(i).Item("LoadCityNameC") & " " & rs.Rows(i).Item("LoadAreaNameC") & "短驳提货发车"
-                                    lStrokeType = 3
                                 End If
                             End If
                             mTrkTrace.TraceAddress = strTraceAddress

@@ -43,15 +43,16 @@ Inherits AWTruckBase.TrkCarLiner
 
         If LoadFromDB(lMyLinerSiteID) = True Then
             ' The first row in ascending order is the nearest following stop.
-            rsCheck = G_objService.DB_ExecSelectSQL("Select TrkCarLinerID From TrkCarLiner Where TrkCarBillID=" & TrkCarBillID & " And LinerSiteIdx>" & LinerSiteIdx & " Order By LinerSiteIdx", False)
+            rsCheck = G_objService.DB_ExecSelectSQL("Select TrkCarLinerID,LinerSiteIdx From TrkCarLiner Where TrkCarBillID=" & TrkCarBillID & " And LinerSiteIdx>" & LinerSiteIdx & " Order By LinerSiteIdx", False)
             If rsCheck.EOF = True Then
                 ErrorMessage = "不可下移!"
                 Return False
             End If
-            LinerSiteIdx = LinerSiteIdx + 1
+            Dim lMyIdx As Integer = LinerSiteIdx
+            LinerSiteIdx = G_objService.SB_MyVal(rsCheck.Fields("LinerSiteIdx").Value)
             SaveToDB()
             LoadFromDB(rsCheck.Fields("TrkCarLinerID").Value)
-            LinerSiteIdx = LinerSiteIdx - 1
+            LinerSiteIdx = lMyIdx
             SaveToDB()
             Return True
         End If

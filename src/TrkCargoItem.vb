@@ -170,7 +170,7 @@ Inherits AWTruckBase.TrkCargoItem
             If SaveToDB() = True Then
                 clsTmp1 = New TrkStockDetail
                 clsTmp1.SetService(G_objService)
-                rsCheck.MoveFirst()
+                If rsCheck.RecordCount > 0 Then rsCheck.MoveFirst()
                 Do Until rsCheck.EOF
                     If clsTmp1.LoadFromDB(rsCheck.Fields("TrkStockDetailID").Value) = True Then
                         clsTmp1.StockDtlQty = lMyQty
@@ -183,7 +183,7 @@ Inherits AWTruckBase.TrkCargoItem
 
                 clsTmp2 = New TrkTransItem
                 clsTmp2.SetService(G_objService)
-                rsTransItem.MoveFirst()
+                If rsTransItem.RecordCount > 0 Then rsTransItem.MoveFirst()
                 Do Until rsTransItem.EOF
                     If clsTmp2.LoadFromDB(rsTransItem.Fields("TrkTransItemID").Value) = True Then
                         clsTmp2.TransItemQty = lMyQty

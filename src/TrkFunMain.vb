@@ -40,10 +40,9 @@ Public Class TrkFunMain
         Dim objBill As TrkCBWholeBill
         ' CType throws InvalidCastException unless oOrderBill is a TrkCBWholeBill.
         objBill = CType(oOrderBill, TrkCBWholeBill)
-        ' When the address does not load, the bill is left unchanged and True is still returned,
-        ' so callers cannot tell a load failure from success.
+        ' When the address does not load, the bill is left unchanged and False is returned.
         If Not objAddress.LoadFromDB(CInt(G_objService.SB_MyVal(strAddressID))) Then
-            Return True
+            Return False
         End If
         objBill.Obj_Shipper.ShipperPersonNo = objAddress.AddressContact
         objBill.Obj_Shipper.Shippertel = objAddress.AddressTel
@@ -63,7 +62,7 @@ Public Class TrkFunMain
         Dim objBill As TrkCBWholeBill
         objBill = CType(oOrderBill, TrkCBWholeBill)
         If Not objAddress.LoadFromDB(CInt(G_objService.SB_MyVal(strAddressID))) Then
-            Return True
+            Return False
         End If
         objBill.Obj_Shipper.ConsigneePerson = objAddress.AddressContact
         objBill.Obj_Shipper.ConsigneeTel = objAddress.AddressTel

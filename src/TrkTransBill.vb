@@ -41,9 +41,9 @@ Public Class TrkTransBill
         sSQL = sSQL + " where TrkTransBill.TrkTransBillID =" & lMyTrkTransBillID
 
         oADOTable = G_objService.DB_ExecSelectSQLTable(sSQL, False)
-        ' A vehicle trip at status 35 or above blocks the delete. A lower status goes on to the
-        ' full delete.
-        If G_objService.SB_MyVal(oADOTable.Rows(0)("CarBillStatus")) >= 35 Then
+        ' A vehicle trip at status 35 or above blocks the delete. A lower status, or no trip,
+        ' goes on to the full delete.
+        If oADOTable.Rows.Count > 0 AndAlso G_objService.SB_MyVal(oADOTable.Rows(0)("CarBillStatus")) >= 35 Then
             ErrorMessage = "已经装货完成，不可删除!"
             Return False
         End If

@@ -33,8 +33,8 @@ Public Class TrkTransItem
     End Function
 
     ''' <summary>
-    ''' Deletes the line unless its car bill's status is 35 or higher. Below 35, the call goes on to
-    ''' Delete.
+    ''' Deletes the line unless its car bill's status is 35 or higher. Below 35, or with no car bill,
+    ''' the call goes on to Delete.
     ''' </summary>
     Public Function SubJudge(ByVal lMyTrkTransItemID As Integer) As Boolean
         Dim strSql As String = "select TrkCarBill.CarBillStatus " & _
@@ -43,7 +43,7 @@ Public Class TrkTransItem
                                 " inner join TrkCarBill on TrkCarBill.TrkCarBillID=trktransbill.TrkCarBillID" & _
                                 " where TrkTransItem.TrkTransItemID=" & lMyTrkTransItemID
         Dim trChk As DataTable = Me.G_objService.DB_ExecSelectSQLTable(strSql, False)
-        If Me.G_objService.SB_MyVal(trChk.Rows(0)("CarBillStatus")) >= 35 Then
+        If trChk.Rows.Count > 0 AndAlso Me.G_objService.SB_MyVal(trChk.Rows(0)("CarBillStatus")) >= 35 Then
             Me.ErrorMessage = "已经装货完成，不可删除!"
             Return False
         Else

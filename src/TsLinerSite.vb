@@ -79,20 +79,20 @@ Public Class TsLinerSite
         End If
     End Function
     ''' <summary>
-    ''' Takes the nearest stop with a higher index. This stop gets idx+1 and that one gets its own
-    ''' idx-1. With numbering kept contiguous, as Delete leaves it, this is a plain swap.
+    ''' Takes the nearest stop with a higher index, and the two stops swap their indices.
     ''' </summary>
     Public Function MakeDown(ByVal lMyLinerSiteID As Integer) As Boolean
         If MyBase.LoadFromDB(lMyLinerSiteID) Then
-            Dim rsMy As ADODB.Recordset = Me.G_objService.DB_ExecSelectSQL("Select LinerSiteID From TsLinerSite Where LinerNo='" & Replace(Me.LinerNo, "'", "''") & "' And LinerSiteIdx>" & Me.LinerSiteIdx & " Order By LinerSiteIdx")
+            Dim rsMy As ADODB.Recordset = Me.G_objService.DB_ExecSelectSQL("Select LinerSiteID,LinerSiteIdx From TsLinerSite Where LinerNo='" & Replace(Me.LinerNo, "'", "''") & "' And LinerSiteIdx>" & Me.LinerSiteIdx & " Order By LinerSiteIdx")
             If rsMy.EOF Then
                 Me.ErrorMessage = "不可下移!"
                 Return False
             End If
-            Me.LinerSiteIdx = Me.LinerSiteIdx + 1
+            Dim lMyIdx As Integer = Me.LinerSiteIdx
+            Me.LinerSiteIdx = Me.G_objService.SB_MyVal(rsMy.Fields("LinerSiteIdx").Value)
             MyBase.SaveToDB()
             MyBase.LoadFromDB(rsMy.Fields("LinerSiteID").Value)
-            Me.LinerSiteIdx = Me.LinerSiteIdx - 1
+            Me.LinerSiteIdx = lMyIdx
             MyBase.SaveToDB()
             Return True
         Else

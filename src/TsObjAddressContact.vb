@@ -403,6 +403,7 @@ L0:
         Me.strContactMobile = ""
         Me.lContactType = -1
         Me.dtMakingDate = CDate("1900-01-01")
+        Me.strMakingPersonNo = ""
         Me.lValidFlag = 1
         Me.lDeleteFlag = -1
     End Sub

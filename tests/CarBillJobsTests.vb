@@ -123,6 +123,8 @@ Public Class CarBillJobsTests
     Public Sub C5_StatusSteps()
         Dim objSvc = NewServer()
         Dim o = Stowed(objSvc)
+        ' Arrival needs a trip trace (CurrCBLStatus above 500) for every order on the bill.
+        Exec(objSvc, "Insert Into TrkTrace (OrderBillID,CurrCBLStatus) Values (1,501)")
         Dim oTrace As New TrkTrace
         oTrace.TraceAddress = "Gate 3"
         oTrace.MakingPersonNo = "P02"
@@ -149,7 +151,11 @@ Public Class CarBillJobsTests
         Assert.Equal(4, Num(objSvc, "Select Count(*) From TrkLogTMS Where LogNote Like '订单状态操作至%'"))
         ' The trace given at departure is copied onto the bill with the status it left.
         Assert.Equal("Gate 3|P02|30|1", Str(objSvc, "Select TraceAddress||'|'||MakingPersonNo||'|'||CurrCBLStatus||'|'||TraceFromType From TrkTrace Where TrkCarBillID=1"))
-        Assert.Equal(3, Num(objSvc, "Select Count(*) From TrkTrace Where OrderBillID=1"))
+        Assert.Equal(3, Num(objSvc, "Select Count(*) From TrkTrace Where OrderBillID=1 And CurrCBLStatus<500"))
+        ' Bill 2 carries order 1, which has a trip trace, and order 2, which has none.
+        Exec(objSvc, "Insert Into TrkCarBill (TrkCarBillID) Values (2);Insert Into TrkTransBill (OrderBillID,TrkCarBillID) Values (1,2),(2,2)")
+        Assert.False(o.MakeStatusArrive(2))
+        Assert.Equal("运单下存在无行程跟踪信息的订单，不可操作!", o.ErrorMessage)
     End Sub
 
     <Fact>
@@ -178,6 +184,16 @@ Public Class CarBillJobsTests
         Assert.True(o.SubCarBillClose(1, 1), o.ErrorMessage)
         Assert.Equal("215|1", Str(objSvc, "Select CarBillStatus||'|'||OrderNode10Flag From TrkCarBill,SvcOrderNode Where SvcOrderNode.TrkCarBillID=1"))
         Assert.Equal(5, Num(objSvc, "Select Count(*) From TrkLogTMS Where TrkCarBillID=1 And LogNote Like '运单状态操作至%'"))
+
+        ' A short-haul delivery bill departing with orders 2 and 3: each order gets the departure trace.
+        Exec(objSvc, "Insert Into TrkCarBill (TrkCarBillID,CarBillType,CarBillOpType) Values (2,1,2);Insert Into TrkTransBill (OrderBillID,TrkCarBillID) Values (2,2),(3,2);" &
+            "Insert Into SvcOrderBill (OrderBillID,OrderPortID) Values (2,2),(3,2);Insert Into SvcOrderPort (OrderPortID,DestCityNo) Values (2,'BJ');Insert Into MTCity (CityNo,CityNameC) Values ('BJ','Beijing')")
+        Assert.True(o.MakeCarStowage(2, 35), o.ErrorMessage)
+        Assert.Equal("2:Beijing短驳送货发车:1,3:Beijing短驳送货发车:1", Str(objSvc, "Select group_concat(OrderBillID||':'||TraceAddress||':'||CurrOBLStatus) From (Select * From TrkTrace Where OrderBillID>1 Order By OrderBillID)"))
+        ' A cancelled bill (220) is set back to signed and then closed.
+        Exec(objSvc, "Insert Into TrkCarBill (TrkCarBillID,CarBillStatus) Values (3,220)")
+        Assert.True(o.SubCarBillClose(3, 1), o.ErrorMessage)
+        Assert.Equal(215, Num(objSvc, "Select CarBillStatus From TrkCarBill Where TrkCarBillID=3"))
     End Sub
 
     <Fact>
@@ -196,6 +212,10 @@ Public Class CarBillJobsTests
         Assert.Equal("B11P01,A20P01,C32P01", Str(objSvc, strRoute))
         Assert.True(oLiner.MakeDown(1), oLiner.ErrorMessage)
         Assert.Equal("B11P01,C22P01,A30P01", Str(objSvc, strRoute))
+        ' Across a gap in the indices, C (row 3) and A swap theirs.
+        Exec(objSvc, "Update TrkCarLiner Set LinerSiteIdx=4 Where LinerSiteNo='A'")
+        Assert.True(oLiner.MakeDown(3), oLiner.ErrorMessage)
+        Assert.Equal("B11P01,A20P01,C42P01", Str(objSvc, strRoute))
     End Sub
 
     <Fact>
@@ -221,10 +241,11 @@ Public Class CarBillJobsTests
             "Insert Into TsInputFee (FeeGroupNo,FeeTypeNo,UnitPrice,MinFee,TaxAmount,StkFromDayCount,StkToDayCount) Values ('G3','386',0.1,100,1000,0,1000);" &
             "Insert Into TrkCarBill (TrkCarBillID,OrderBillID,TruckCarrierNo,OPNote,CarTotalWT) Values (1,1,'7','G3',300);" &
             "Insert Into TrkTransBill (OrderBillID,TrkCarBillID,TransBillWT) Values (2,1,100),(3,1,100),(4,1,100);" &
-            "Insert Into MTObject Values ('7','Carrier'||char(13)||char(10),1);Insert Into MTFeeType Values ('386','运费',1,2)")
+            "Insert Into MTObject Values ('7','Carrier'||char(13)||char(10),1);Insert Into MTFeeType Values ('386','运费',1,2);" &
+            "Insert Into TrkStockItem (TrkStockItemID,TrkStockID) Values (5,1)")
         Dim o = Bill(objSvc)
-        ' The template gives 500 kg x 0.5; the item without a cost center is left out.
-        Assert.True(o.GenerateFee(1, 1), o.ErrorMessage)
+        ' Stock item 5 lies in stock 1 of order 1. The template gives 500 kg x 0.5; the item without a cost center is left out.
+        Assert.True(o.GenerateFee(1, 5), o.ErrorMessage)
         Assert.Equal("1|9|12|250|PC|P01", Str(objSvc, "Select group_concat(OrderBillID||'|'||FeeObjectNo||'|'||FeeTypeNo||'|'||TotalFeeAmount||'|'||Costcenter||'|'||MakingPersonNo) From SvcAccount"))
 
         ' 300 kg x 0.1 is raised to the minimum 100, shared by weight over the three trans bills.
@@ -252,6 +273,12 @@ Public Class CarBillJobsTests
         Assert.True(o.UnlockCarBillFee(1, lAccountID), o.ErrorMessage)
         Assert.Equal("", Str(objSvc, strShares))
         Assert.Equal(1, Num(objSvc, "Select Count(*) From SvcAccount"))
+
+        ' Bill 2 has no OPNote: the template comes from its liner, carrier and receipt type; a tax field of 0 leaves no tax.
+        Exec(objSvc, "Insert Into TrkCarBill (TrkCarBillID,CarBillLinerNo,TruckCarrierNo,CarTotalWT) Values (2,'L2','8',100);Insert Into TrkTransBill (OrderBillID,TrkCarBillID,TransBillWT) Values (5,2,100);" &
+            "Insert Into MTFeeGroup (FeeGroupNo,LinerNo,CustomerNo,FeeGroupType) Values ('G4','L2','8',3);Insert Into TsInputFee (FeeGroupNo,FeeTypeNo,UnitPrice,StkToDayCount) Values ('G4','386',2,1000)")
+        Assert.True(o.ShareCarBillFee(2), o.ErrorMessage)
+        Assert.Equal("5:200:0:0", Str(objSvc, "Select SvcOrderFee.OrderBillID||':'||FeeAmount||':'||TotalTaxAmount||':'||TaxAmount From SvcOrderFee,SvcAccount Where SvcOrderFee.AccountID=SvcAccount.AccountID And TrkCarBillID=2"))
     End Sub
 
     <Fact>
@@ -290,6 +317,8 @@ Public Class CarBillJobsTests
         Assert.Equal("TrkCarBillID错误!", o.ErrorMessage)
         Assert.False(o.MakeStowageStockItem(0, 1, "", 1, -1, -1))
         Assert.Equal("TrkCarBillID不能为空！", o.ErrorMessage)
+        Assert.False(o.MakeStowageStockItem(9, 1, "", 1, -1, -1))
+        Assert.Equal("TrkCarBillID错误！", o.ErrorMessage)
         Assert.False(o.MakeStowageStock(0, 1, ""))
         Assert.Equal("TrkCarBillID不能为空！", o.ErrorMessage)
         Assert.Equal(-1, o.SubMakeCarStockItem(0, 1, 1, -1, -1))
@@ -349,6 +378,8 @@ Public Class CarBillJobsTests
         Assert.Equal("当前状态不为签收，不能修改为已完成", o.ErrorMessage)
         Assert.False(o.SubCarBillClose(9, 1))
         Assert.Equal("KeyID错误,请选择正确的数据！", o.ErrorMessage)
+        Assert.False(o.MakeCarStowage(9, 5))
+        Assert.Equal("数据装载失败！", o.ErrorMessage)
         Exec(objSvc, "Update TrkCarBill Set CarBillStatus=200")
         Assert.False(o.SubCarBillClose(2, 0))
         Assert.Equal("当前运单应付未存在费用记录，是否要继续完成操作？！", o.ErrorMessage)
@@ -426,5 +457,9 @@ Public Class CarBillJobsTests
         Assert.False(o.UnlockCarBillFee(1, 3))
         Assert.Equal("未查询到订单账单信息！", o.ErrorMessage)
         Assert.Equal("1,2", Str(objSvc, "Select group_concat(AccountID) From SvcAccount"))
+        ' The change of the order's fee on account 2 fails in the database.
+        Exec(objSvc, "Update SvcAccount Set ConfirmFlag=1;Create Trigger NoChange Before Update On SvcAccount When old.AccountID=2 Begin Select Raise(Abort,'locked'); End")
+        Assert.False(o.CarBillChangeConfirmFlag(1, "运费", "Carrier", 0))
+        Assert.Contains("ID 2,", o.ErrorMessage)
     End Sub
 End Class

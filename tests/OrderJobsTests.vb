@@ -270,8 +270,8 @@ Public Class OrderJobsTests
         Assert.Equal("Li/021-1/139/1 Bund", String.Join("/", s.ShipperPersonNo, s.Shippertel, s.ShipperFax, s.Shipper))
         Assert.Equal("Wang/010-2/138/2 Chang An", String.Join("/", s.ConsigneePerson, s.ConsigneeTel, s.ConsigneeTax, s.Consignee))
         Assert.Equal("P31/SH/PD/P11/BJ/CY", String.Join("/", p.LoadProvinceNo, p.LoadCityNo, p.LoadAreaNo, p.DestProvinceNo, p.DestCityNo, p.DestAreaNo))
-        ' An address that does not load leaves the bill as it is.
-        Assert.True(f.MakeAddrShipper(o, "99"))
+        ' An address that does not load leaves the bill as it is and is reported.
+        Assert.False(f.MakeAddrShipper(o, "99"))
         Assert.Equal("1 Bund", s.Shipper)
     End Sub
 
@@ -291,7 +291,9 @@ Public Class OrderJobsTests
         Assert.Equal(dt, CDate(Str(svc, "Select OrderNode3Date" & strOrder)))
         Assert.Equal(0.0, Num(svc, "Select Count(*)" & strOrder & " And (OrderNode3ActualDate Like '1900%' Or OrderNodeActualDate Like '1900%' Or OrderNode2Flag<>0)"))
         Assert.Equal("1/P01/0", Str(svc, "Select OrderNode2Flag||'/'||OrderNode2PersonNo||'/'||OrderNode3Flag From SvcOrderNode Where TrkCarBillID=9"))
-        ' A flag without columns fails the update.
+        ' A flag without columns fails the update; a node row that cannot be inserted fails the save.
         Assert.False(n.MakeEachSave(7, -1, 11, dt))
+        Exec(svc, "Create Trigger NoNode Before Insert On SvcOrderNode Begin Select Raise(Abort,'full'); End")
+        Assert.False(n.MakeEachSave(8, -1, 3, dt))
     End Sub
 End Class

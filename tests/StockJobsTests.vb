@@ -329,6 +329,10 @@ Public Class StockJobsTests
         b.CargoItemQty = 7
         Assert.True(c.AddLog1(a, b))
         Assert.Equal("货物件数由5修改成了7,", LastLog(s))
+        ' A line with no stock or trans rows yet is corrected alone.
+        Exec(s, "Insert Into TrkCargoItem (TrkCargoItemID,OrderBillID,CargoItemQty) Values (3,1,10)")
+        Assert.True(c.MakeUpdateQty(3, 8, -1, -1), c.ErrorMessage)
+        Assert.Equal("8", Rows(s, "Select CargoItemQty From TrkCargoItem Where TrkCargoItemID=3"))
     End Sub
 
     <Fact>

@@ -67,6 +67,10 @@ Public Class TransportJobsTests
         Assert.True(oBill.Delete(1), oBill.ErrorMessage)
         Assert.Equal("0|0", Str(objSvc, "Select Count(*)||'|'||(Select CarBillStatus From TrkCarBill) From TrkTransItem"))
         Assert.False(oBill.Delete(1))
+        ' A bill on no car bill passes the status check and is deleted.
+        Exec(objSvc, "Insert Into TrkTransBill (TrkTransBillID, OrderBillID) Values (5, 9)")
+        Assert.True(oBill.SubJudge(5), oBill.ErrorMessage)
+        Assert.Equal(0, Num(objSvc, "Select Count(*) From TrkTransBill Where TrkTransBillID=5"))
     End Sub
 
     <Fact>
@@ -104,6 +108,11 @@ Public Class TransportJobsTests
         Assert.True(oItem.SubJudge(1), oItem.ErrorMessage)
         Assert.Equal("0|0|0", Str(objSvc, "Select (Select Count(*) From TrkTransItem)||'|'||(Select Count(*) From TrkStockDetail)||'|'||(Select Count(*) From TrkTransBill)"))
         Assert.Equal("0|0", Str(objSvc, "Select CarTotalQty||'|'||CarBillStatus From TrkCarBill"))
+        ' A line whose bill is on no car bill is deleted; an unknown line is refused.
+        Exec(objSvc, "Insert Into TrkTransBill (TrkTransBillID) Values (5); Insert Into TrkTransItem (TrkTransItemID, TrkTransBillID) Values (5, 5)")
+        Assert.True(oItem.SubJudge(5), oItem.ErrorMessage)
+        Assert.Equal(0, Num(objSvc, "Select Count(*) From TrkTransItem"))
+        Assert.False(oItem.SubJudge(9))
     End Sub
 
     <Fact>
@@ -146,6 +155,10 @@ Public Class TransportJobsTests
         Assert.Equal("C1,B2,D3", Str(objSvc, strOrder))
         Assert.False(oSite.Delete(1))
         Assert.Equal("操作数据错误!", oSite.ErrorMessage)
+        ' Across a gap in the indices, B (id 2) and D swap theirs.
+        Exec(objSvc, "Update TsLinerSite Set LinerSiteIdx=4 Where LinerSiteNo='D'")
+        Assert.True(oSite.MakeDown(2), oSite.ErrorMessage)
+        Assert.Equal("C1,D2,B4", Str(objSvc, strOrder))
     End Sub
 
     <Fact>

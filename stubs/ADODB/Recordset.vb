@@ -93,6 +93,7 @@ Public Class Recordset
     End Sub
 
     Public Sub MoveFirst()
+        If oRows.Count = 0 Then Throw New InvalidOperationException("Either BOF or EOF is True.")
         lPos = 0
     End Sub
 End Class
