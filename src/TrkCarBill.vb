@@ -1470,8 +1470,8 @@ Partial Public Class TrkCarBill
                                     ' With TaxRateType 1060, a share of 106.00 gives
                                     ' TotalTaxAmount 100.00 and TaxAmount 6.00.
                                     ' A TaxRateType of 0 leaves both tax fields at 0.
-                                    If fee.Obj_Acc.TaxRateType > 0 Then fee.Obj_Acc.TotalTaxAmount = fee.Obj_Acc.TotalFeeAmount / (fee.Obj_Acc.TaxRateType / 1000)
                                     If fee.Obj_Acc.TaxRateType > 0 Then
+                                        fee.Obj_Acc.TotalTaxAmount = fee.Obj_Acc.TotalFeeAmount / (fee.Obj_Acc.TaxRateType / 1000)
                                         fee.Obj_Acc.TaxAmount = fee.Obj_Acc.TotalFeeAmount - fee.Obj_Acc.TotalTaxAmount
                                     End If
                                     fee.Obj_Acc.ConfirmDate = Now()
