@@ -31,14 +31,6 @@ Public Class CarBillJobsTests
         Return o
     End Function
 
-    Private Shared Function Num(ByVal objSvc As SysServer, ByVal strSQL As String) As Double
-        Return objSvc.SB_MyVal(Scalar(objSvc, strSQL))
-    End Function
-
-    Private Shared Function Str(ByVal objSvc As SysServer, ByVal strSQL As String) As String
-        Return objSvc.SB_MyTrim(Scalar(objSvc, strSQL))
-    End Function
-
     <Fact>
     Public Sub C1_SaveCarBill()
         Dim objSvc = NewServer()

@@ -16,14 +16,6 @@ Public Class OrderJobsTests
         Return lID
     End Function
 
-    Private Shared Function Str(ByVal svc As SysServer, ByVal strSQL As String) As String
-        Return svc.SB_MyTrim(Scalar(svc, strSQL))
-    End Function
-
-    Private Shared Function Num(ByVal svc As SysServer, ByVal strSQL As String) As Double
-        Return svc.SB_MyVal(Scalar(svc, strSQL))
-    End Function
-
     <Fact>
     Public Sub O1_SaveNewOrder()
         Dim svc = NewServer()

@@ -22,4 +22,14 @@ Public Module TestDb
         If rs.EOF Then Return Nothing
         Return rs.Fields(0).Value
     End Function
+
+    ''' <summary>The first value of a query as a number.</summary>
+    Public Function Num(ByVal objSvc As SysServer, ByVal strSQL As String) As Double
+        Return objSvc.SB_MyVal(Scalar(objSvc, strSQL))
+    End Function
+
+    ''' <summary>The first value of a query as trimmed text.</summary>
+    Public Function Str(ByVal objSvc As SysServer, ByVal strSQL As String) As String
+        Return objSvc.SB_MyTrim(Scalar(objSvc, strSQL))
+    End Function
 End Module

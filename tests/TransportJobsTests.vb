@@ -3,14 +3,6 @@ Imports Status = Fennoza.AWSysBase.SysConst.SysObjStatusConstants
 
 ''' <summary>Jobs T1-T8: trans bills and items, route sites, truck bills, accidents, drivers, contacts, traces.</summary>
 Public Class TransportJobsTests
-    Private Shared Function Num(ByVal objSvc As SysServer, ByVal strSQL As String) As Double
-        Return objSvc.SB_MyVal(Scalar(objSvc, strSQL))
-    End Function
-
-    Private Shared Function Str(ByVal objSvc As SysServer, ByVal strSQL As String) As String
-        Return objSvc.SB_MyTrim(Scalar(objSvc, strSQL))
-    End Function
-
     ''' <summary>A car bill at status 5 (id 1) and one trans bill on it for order 7 (id 1).</summary>
     Private Shared Function NewCarAndBill() As SysServer
         Dim objSvc = NewServer()
