@@ -369,7 +369,7 @@ Partial Public Class TrkCarBill
         strSQL += vbCrLf & vbTab & "And (StockItemInQty-StockItemOutQty)>0 "
         strSQL += vbCrLf & vbTab & "And TrkStockItem.TrkStockItemID=" & lMyTrkStockItemID
         strSQL += vbCrLf & vbTab & "Inner Join SvcOrderBill On TrkCargoItem.OrderBillID=SvcOrderBill.OrderBillID"
-        strSQL += vbCrLf & vbTab & "And SvcOrderBill.OBLInnerType=182"
+        strSQL += vbCrLf & vbTab & "And SvcOrderBill.OBLInnerType=" & SysConst.SysOBLInnerType.OrderTMSOrder
         strSQL += vbCrLf & vbTab & "Inner Join TrkStock On SvcOrderBill.OrderBillID = TrkStock.OrderBillID"
         strSQL += vbCrLf & vbTab & "And TrkStockItem.TrkStockID = TrkStock.TrkStockID"
         strSQL += vbCrLf & vbTab & "And TrkStock.StockSiteType!=" & SysConst.TMSStockSiteType.CrossDoor
@@ -392,7 +392,7 @@ Partial Public Class TrkCarBill
         Dim dStatus As Double
         dStatus = G_objService.SB_MyVal(dt_Bill.Rows(0)("CarBillStatus"))
         ' From status 35 upward no more stowage is accepted. MakeStatusDepart uses the same limit.
-        If dStatus >= 35 Then
+        If dStatus >= SysConst.TMSCarBillStatus.CarDepart Then
             ErrorMessage = "已经装货完成，不可配载!"
             Return False
         End If
@@ -540,7 +540,7 @@ Partial Public Class TrkCarBill
         Dim lStatus As Integer
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
-            If lStatus >= 5 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarStowage Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -561,7 +561,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
-            If lStatus >= 25 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarVerify Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -585,7 +585,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
             strSiteNo = G_objService.SB_MyTrim(rs.Fields("CarBillSiteNo").Value)
-            If lStatus >= 35 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarDepart Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -616,7 +616,7 @@ Partial Public Class TrkCarBill
 
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
-            If lStatus >= 50 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarInTransit Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -642,7 +642,7 @@ Partial Public Class TrkCarBill
 
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
-            If lStatus >= 85 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarArrive Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -683,7 +683,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
-            If lStatus >= 90 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarUnload Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -705,7 +705,7 @@ Partial Public Class TrkCarBill
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
             ' This only validates. A status below 200 returns True and nothing is written.
-            If lStatus >= 200 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarSendSign Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -726,7 +726,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
-            If lStatus >= 215 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarOver Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -964,7 +964,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
-            If lStatus >= 10 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarReady Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -986,7 +986,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
-            If lStatus >= 30 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarBeginLoad Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -1008,7 +1008,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
-            If lStatus >= 20 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarEndLoad Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -1030,7 +1030,7 @@ Partial Public Class TrkCarBill
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
 
-            If lStatus >= 80 Then
+            If lStatus >= SysConst.TMSCarBillStatus.CarTransit Then
                 ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lStatus) & ",不可操作!"
                 Return False
             End If
@@ -1879,9 +1879,9 @@ Partial Public Class TrkCarBill
                     ErrorMessage = "运输完成失败！"
                     Return False
                 End If
-                Me.CarBillStatus = 200
+                Me.CarBillStatus = SysConst.TMSCarBillStatus.CarSendSign
             End If
-            If Not Me.CarBillStatus = 200 Then
+            If Not Me.CarBillStatus = SysConst.TMSCarBillStatus.CarSendSign Then
                 ErrorMessage = "当前状态不为签收，不能修改为已完成"
                 Return False
             End If
@@ -1892,7 +1892,7 @@ Partial Public Class TrkCarBill
 
         obj = New TrkCarBill_Status
         obj.SetService(Me.G_objService)
-        If Not obj.MakeCarStowage(lTrkCarBillID, 215) Then
+        If Not obj.MakeCarStowage(lTrkCarBillID, SysConst.TMSCarBillStatus.CarOver) Then
             ErrorMessage = obj.ErrorMessage
             Return False
         End If

@@ -18,7 +18,7 @@ Public Class TrkCarBill_Status
                 ' example 30 straight to 80.
                 bRet = lMyOldStatus < lMyStatus
                 If bRet = True Then
-                    If lMyStatus = 200 Then
+                    If lMyStatus = SysConst.TMSCarBillStatus.CarSendSign Then
                         Dim strRunlineSQL As String
                         Dim rsT1 As DataTable
                         ' Status 200 is refused unless the bill already has a trace row with
@@ -44,7 +44,7 @@ Public Class TrkCarBill_Status
                         MakeCarNode(lMyTrkCarBillID, lMyStatus)
 
                         '----------------------生成入库单------------------------------------------
-                        If lMyStatus = 80 Then
+                        If lMyStatus = SysConst.TMSCarBillStatus.CarTransit Then
                             ' Stock-in and the arrival trace run only for status 80, after the
                             ' node step. SubMakeInStock reloads this object, so the CarBillType
                             ' and LocDestNo read below come from the database.
@@ -54,7 +54,7 @@ Public Class TrkCarBill_Status
                             objTrkTrace.SetService(Me.G_objService)
                             objTrkTrace.ClearData(False)
 
-                            If Me.CarBillType = 1 Then
+                            If Me.CarBillType = SysConst.SysCarBillType.CarBillCity Then
                                 If Me.CarBillOpType = 1 Then
                                     objTrkTrace.TraceAddress = "提货完成 " & Now.ToString("yyyy-MM-dd HH:mm:ss") & "  " & SubSiteNamec(Me.LocDestNo)
                                 Else
@@ -72,17 +72,18 @@ Public Class TrkCarBill_Status
                             ' So a bill that reached 80 through this method later passes the trace
                             ' check for status 200.
                             objTrkTrace.CurrCBLStatus = 2
-                            ' Parameter 101 fills every PersonNo field written in this class.
-                            objTrkTrace.MakingPersonNo = Me.G_objService.LG_GetParaStr(101)
+                            ' The logged-in person (LGParaType.PerNo) fills every PersonNo field
+                            ' written in this class.
+                            objTrkTrace.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
                             objTrkTrace.SaveToDB()
                         End If
                         '----------------------生成入库单------------------------------------------
 
-                        G_MakeLogTMS(Me.G_objService, SysLogType.Log_TMS_OrderBill, "运单状态操作至" & Me.G_objService.CO_ConvertToString(CType(8000000, AWSysBase.SysConst.AllConstants), lMyStatus), -1, lMyTrkCarBillID, -1, -1)
+                        G_MakeLogTMS(Me.G_objService, SysLogType.Log_TMS_OrderBill, "运单状态操作至" & Me.G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lMyStatus), -1, lMyTrkCarBillID, -1, -1)
                         MakeCarStowage = True
                         Exit Function
                     Else
-                        Me.ErrorMessage = "运单修改状态至(" & Me.G_objService.CO_ConvertToString(CType(8000000, AWSysBase.SysConst.AllConstants), lMyStatus) & ")失败"
+                        Me.ErrorMessage = "运单修改状态至(" & Me.G_objService.CO_ConvertToString(SysConst.AllConstants.AllDisplayConstants.TMSCarBillStatus, lMyStatus) & ")失败"
                         MakeCarStowage = False
                         Exit Function
                     End If
@@ -125,69 +126,69 @@ Public Class TrkCarBill_Status
         If objOrderNode.LoadFromDB(lOrderNodeID) = True Then
             strSQL = ""
             Select Case lMyStatus
-                Case 5
+                Case SysConst.TMSCarBillStatus.CarStowage
                     ' The flag check keeps the first recorded person and time. Later calls for the
                     ' same step leave them as they are.
                     If objOrderNode.OrderNode2Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode2Flag =1 ,OrderNode2PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode2Date ='" & Now & "',OrderNode2ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode2Flag =1 ,OrderNode2PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode2Date ='" & Now & "',OrderNode2ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                     End If
-                Case 30
+                Case SysConst.TMSCarBillStatus.CarBeginLoad
                     If objOrderNode.OrderNode3Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode3Flag =1 ,OrderNode3PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode3Date ='" & Now & "',OrderNode3ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode3Flag =1 ,OrderNode3PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode3Date ='" & Now & "',OrderNode3ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
                     End If
-                Case 35
+                Case SysConst.TMSCarBillStatus.CarDepart
                     If objOrderNode.OrderNode4Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
                     End If
 
                     If objOrderNode.OrderNode5Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
                         ' Raising lMyStatus to 50 makes UpDateOrderStatus run its 50 branch
                         ' instead of the 35 branch whenever node 5 is first set here. The
                         ' parameter is ByVal, so the caller's value stays 35.
-                        lMyStatus = 50
+                        lMyStatus = SysConst.TMSCarBillStatus.CarInTransit
                     End If
-                Case 50
+                Case SysConst.TMSCarBillStatus.CarInTransit
                     If objOrderNode.OrderNode4Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
                     End If
                     If objOrderNode.OrderNode5Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
                     End If
-                Case 80
+                Case SysConst.TMSCarBillStatus.CarTransit
                     If objOrderNode.OrderNode6Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode6Flag =1 ,OrderNode6PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode6Date ='" & Now & "',OrderNode6ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode6Flag =1 ,OrderNode6PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode6Date ='" & Now & "',OrderNode6ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
                     End If
-                Case 200
+                Case SysConst.TMSCarBillStatus.CarSendSign
                     If objOrderNode.OrderNode9Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode9Flag =1 ,OrderNode9PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode9Date ='" & Now & "',OrderNode9ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode9Flag =1 ,OrderNode9PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode9Date ='" & Now & "',OrderNode9ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
                     End If
-                Case 215
+                Case SysConst.TMSCarBillStatus.CarOver
                     If objOrderNode.OrderNode10Flag = 0 Then
-                        strSQL = "update SvcOrderNode set OrderNode10Flag =1 ,OrderNode10PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode10Date ='" & Now & "',OrderNode10ActualDate='" & Now & "'"
+                        strSQL = "update SvcOrderNode set OrderNode10Flag =1 ,OrderNode10PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode10Date ='" & Now & "',OrderNode10ActualDate='" & Now & "'"
                         strSQL = strSQL & " where TrkCarBillID =" & lMyTrkCarBillID
                         Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
                         BUpdate = True
@@ -213,45 +214,45 @@ Public Class TrkCarBill_Status
         ' Reloads this object from the database, so field values set on it but not saved are
         ' replaced.
         If Me.LoadFromDB(lMyTrkCarBillID) = True Then
-            If Me.CarBillType = 0 Then '干线操作
+            If Me.CarBillType = SysConst.SysCarBillType.CarBillCountry Then '干线操作
                 Select Case CInt(lMyStatus)
-                    Case 30
-                        Call MakeOrderBillInfo(lMyTrkCarBillID, 25)
-                    Case 35 '发车
-                        Call MakeOrderBillInfo(lMyTrkCarBillID, 30)  '发运
+                    Case SysConst.TMSCarBillStatus.CarBeginLoad
+                        Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderPickLoad)
+                    Case SysConst.TMSCarBillStatus.CarDepart '发车
+                        Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderPickOver)  '发运
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "干线发车", 1)
                         Call Me.SubMakeTransStatus(lMyTrkCarBillID, 0)
-                    Case 50
-                        Call Me.MakeOrderBillInfo(lMyTrkCarBillID, 50)
+                    Case SysConst.TMSCarBillStatus.CarInTransit
+                        Call Me.MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderLongDepart)
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "干线发车", 1)
                         Call Me.SubMakeTransStatus(lMyTrkCarBillID, 0)
-                    Case 80
-                        Call MakeOrderBillInfo(lMyTrkCarBillID, 80)
+                    Case SysConst.TMSCarBillStatus.CarTransit
+                        Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderSendStkIn)
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "干线到站", 0) '干线到站
-                    Case 200    '签收
-                        Call MakeOrderBillInfo(lMyTrkCarBillID, 200)
+                    Case SysConst.TMSCarBillStatus.CarSendSign    '签收
+                        Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderSendSignAll)
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "干线签收", 2)
-                    Case 215  '回单交付
+                    Case SysConst.TMSCarBillStatus.CarOver  '回单交付
                 End Select
-            ElseIf Me.CarBillType = 1 Then '短驳操作
+            ElseIf Me.CarBillType = SysConst.SysCarBillType.CarBillCity Then '短驳操作
                 Select Case CInt(lMyStatus)
-                    Case 30
-                        Call MakeOrderBillInfo(lMyTrkCarBillID, 25)
-                    Case 35 '发车
-                        Call MakeOrderBillInfo(lMyTrkCarBillID, 30)
+                    Case SysConst.TMSCarBillStatus.CarBeginLoad
+                        Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderPickLoad)
+                    Case SysConst.TMSCarBillStatus.CarDepart '发车
+                        Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderPickOver)
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "短驳发车", 1)
                         Call Me.SubMakeTransStatus(lMyTrkCarBillID, 0)
-                    Case 50
-                        Call MakeOrderBillInfo(lMyTrkCarBillID, 50)
+                    Case SysConst.TMSCarBillStatus.CarInTransit
+                        Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderLongDepart)
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "短驳发车", 1)
                         Call Me.SubMakeTransStatus(lMyTrkCarBillID, 0)
-                    Case 80
+                    Case SysConst.TMSCarBillStatus.CarTransit
                         '提货到货不做操作，订单状态不变
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "短驳到站", 0)
-                    Case 200    '签收
-                        Call Me.MakeOrderBillInfo(lMyTrkCarBillID, 200) '回单生成
+                    Case SysConst.TMSCarBillStatus.CarSendSign    '签收
+                        Call Me.MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderSendSignAll) '回单生成
                         Call Me.MakeTrkTrance(lMyTrkCarBillID, "短驳签收", 2)
-                    Case 215  '回单交付
+                    Case SysConst.TMSCarBillStatus.CarOver  '回单交付
 
                 End Select
             End If
@@ -282,9 +283,9 @@ Public Class TrkCarBill_Status
                 ' For status 200 an order changes only if VANtype is 3, or on type 0 bills when
                 ' FixDocIndex is 10, or on type 1 bills when CarBillOpType is 2. Every other
                 ' status updates all linked orders.
-                If lMyStattus = 200 Then '签收
+                If lMyStattus = TMSOrderStatus.OrderSendSignAll Then '签收
                     If rsT.Rows(i).Item("VANtype") <> 3 Then
-                        If rsT.Rows(i).Item("CarBillType") = 0 Then
+                        If rsT.Rows(i).Item("CarBillType") = SysConst.SysCarBillType.CarBillCountry Then
                             '干线订单类型下，只有混合排车订单才能改变状态
                             If rsT.Rows(i).Item("FixDocIndex") = 10 Then
                                 Call Me.SubMakeOrderBillStatus(rsT.Rows(i).Item("OrderBillID"), lMyStattus)
@@ -316,7 +317,7 @@ Public Class TrkCarBill_Status
                 strSQL = "Update SvcOrderBill Set StatusOrderBillType=" & lMyStatus & " Where OrderBillID=" & lMyOrderBillID
                 If Me.G_objService.DB_ExecUpdateSQL(strSQL, False) = True Then
                     MakeOrderBillNode(lMyOrderBillID, lMyStatus)
-                    G_MakeLogTMS(Me.G_objService, SysLogType.Log_TMS_OrderBill, "订单状态操作至" & Me.G_objService.CO_ConvertToString(CType(8000001, AWSysBase.SysConst.AllConstants), lMyStatus), lMyOrderBillID, -1, -1, -1)
+                    G_MakeLogTMS(Me.G_objService, SysLogType.Log_TMS_OrderBill, "订单状态操作至" & Me.G_objService.CO_ConvertToString(AWSysBase.SysConst.AllConstants.SystemValues, lMyStatus), lMyOrderBillID, -1, -1, -1)
                 End If
             End If
         End If
@@ -340,46 +341,46 @@ Public Class TrkCarBill_Status
         End If
 
         Select Case lMyStatus
-            Case 25
+            Case TMSOrderStatus.OrderPickLoad
                 '生单
-                strSQL = "update SvcOrderNode set OrderNode3Flag =1 ,OrderNode3PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode3Date ='" & Now & "',OrderNode3ActualDate='" & Now & "'"
+                strSQL = "update SvcOrderNode set OrderNode3Flag =1 ,OrderNode3PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode3Date ='" & Now & "',OrderNode3ActualDate='" & Now & "'"
                 strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
                 Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
             ' Order status 30 and 50 both mark nodes 4 and 5.
-            Case 30
+            Case TMSOrderStatus.OrderPickOver
                 '揽收
-                strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
+                strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
                 strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
                 Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
-                strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
-                strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
-                Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
-
-            Case 50
-                strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
-                strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
-                Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
-                strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
+                strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
                 strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
                 Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
 
-            Case 80
+            Case TMSOrderStatus.OrderLongDepart
+                strSQL = "update SvcOrderNode set OrderNode4Flag =1 ,OrderNode4PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode4Date ='" & Now & "',OrderNode4ActualDate='" & Now & "'"
+                strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
+                Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
+                strSQL = "update SvcOrderNode set OrderNode5Flag =1 ,OrderNode5PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode5Date ='" & Now & "',OrderNode5ActualDate='" & Now & "'"
+                strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
+                Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
+
+            Case TMSOrderStatus.OrderSendStkIn
                 '发车
-                strSQL = "update SvcOrderNode set OrderNode6Flag =1 ,OrderNode6PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode6Date ='" & Now & "',OrderNode6ActualDate='" & Now & "'"
+                strSQL = "update SvcOrderNode set OrderNode6Flag =1 ,OrderNode6PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode6Date ='" & Now & "',OrderNode6ActualDate='" & Now & "'"
                 strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
                 Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
-            Case 85
+            Case TMSOrderStatus.OrderSendStowage
                 '到货通知
-                strSQL = "update SvcOrderNode set OrderNode7Flag =1 ,OrderNode7PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode7Date ='" & Now & "',OrderNode7ActualDate='" & Now & "'"
+                strSQL = "update SvcOrderNode set OrderNode7Flag =1 ,OrderNode7PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode7Date ='" & Now & "',OrderNode7ActualDate='" & Now & "'"
                 strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
                 Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
-            Case 200
+            Case TMSOrderStatus.OrderSendSignAll
                 '回单生成
-                strSQL = "update SvcOrderNode set OrderNode9Flag =1 ,OrderNode9PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode9Date ='" & Now & "',OrderNode9ActualDate='" & Now & "'"
+                strSQL = "update SvcOrderNode set OrderNode9Flag =1 ,OrderNode9PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode9Date ='" & Now & "',OrderNode9ActualDate='" & Now & "'"
                 strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
                 Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
-            Case 215 '结算单生成
-                strSQL = "update SvcOrderNode set OrderNode10Flag =1 ,OrderNode10PersonNo ='" & Me.G_objService.LG_GetParaStr(101) & "' ,OrderNode10Date ='" & Now & "',OrderNode10ActualDate='" & Now & "'"
+            Case TMSOrderStatus.OrderEndOver '结算单生成
+                strSQL = "update SvcOrderNode set OrderNode10Flag =1 ,OrderNode10PersonNo ='" & Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo) & "' ,OrderNode10Date ='" & Now & "',OrderNode10ActualDate='" & Now & "'"
                 strSQL = strSQL & " where OrderBillID =" & lMyOrderBillID
                 Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
         End Select
@@ -421,7 +422,7 @@ Public Class TrkCarBill_Status
                     mTrkTrace.ClearData(False)
                     Select Case lStrokeType
                         Case 0 '到港
-                            If Me.CarBillType = 1 Then
+                            If Me.CarBillType = SysConst.SysCarBillType.CarBillCity Then
                                 If CarBillOpType = 2 Then
                                     strTraceAddress = "短驳送货到站"
                                 Else
@@ -431,10 +432,10 @@ Public Class TrkCarBill_Status
                             mTrkTrace.TraceAddress = strTraceAddress
                             mTrkTrace.CurrOBLStatus = 2
                         Case 1 '发车
-                            If Me.CarBillType = 0 Then
+                            If Me.CarBillType = SysConst.SysCarBillType.CarBillCountry Then
                                 strTraceAddress = rs.Rows(i).Item("LoadCityNameC") & "干线发车"
                                 lStrokeType = 1
-                            ElseIf Me.CarBillType = 1 Then
+                            ElseIf Me.CarBillType = SysConst.SysCarBillType.CarBillCity Then
                                 If Me.CarBillOpType = 2 Then
                                     strTraceAddress = rs.Rows(i).Item("DestCityNameC") & "短驳送货发车"
                                 Else
@@ -450,7 +451,7 @@ Public Class TrkCarBill_Status
                     mTrkTrace.OrderBillID = rs.Rows(i).Item("OrderBillID")
                     mTrkTrace.MakingDate = Now
                     mTrkTrace.ShowDate = Now
-                    mTrkTrace.MakingPersonNo = Me.G_objService.LG_GetParaStr(101)
+                    mTrkTrace.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
                     mTrkTrace.SaveToDB()
                 Next
             End If
@@ -473,11 +474,11 @@ Public Class TrkCarBill_Status
             Me.ErrorMessage = "数据装载失败！"
             Return
         Else
-            ' Stock goes to the bill's destination site, with parameter 112 as the fallback when
+            ' Stock goes to the bill's destination site, with the local site as the fallback when
             ' LocDestNo is empty.
             AreaSite = Me.LocDestNo
             If AreaSite.Length <= 0 Then
-                AreaSite = Me.G_objService.LG_GetParaStr(112)
+                AreaSite = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.LocSiteNo)
             End If
             strSQL = ""
             strSQL = strSQL & vbCrLf & "Select "
@@ -501,7 +502,7 @@ Public Class TrkCarBill_Status
                     If lVANType = 3 Then
                         xSvcStk.MakeStkInTransBill(AreaSite, 11, lTrkTransBillID)
                     Else
-                        If Me.CarBillType = 0 Then
+                        If Me.CarBillType = SysConst.SysCarBillType.CarBillCountry Then
                             If FixDocIndex = 1 Then '杂订单为入库
                                 xSvcStk.MakeStkInTransBill(AreaSite, 13, lTrkTransBillID)
                             Else
@@ -538,7 +539,7 @@ Public Class TrkCarBill_Status
     ''' </summary>
     Public Sub SubMakeTransStatus(lMyTrkCarBillID As Integer, lMyTransStatus As Integer)
         If Me.LoadFromDB(lMyTrkCarBillID) Then
-            If Me.CarBillType = 1 Then
+            If Me.CarBillType = SysConst.SysCarBillType.CarBillCity Then
                 If Me.CarBillOpType = 2 Then
                     lMyTransStatus = 30
                 Else
@@ -563,7 +564,7 @@ Public Class TrkCarBill_Status
             For i As Integer = 0 To rs.Rows.Count - 1
                 ' Only orders whose OBLInnerType is 182 get MOut1ID. Other orders linked to the
                 ' bill are left unchanged.
-                Me.G_objService.DB_ExecUpdateSQL("Update SvcOrderBill Set MOut1ID=" & lMyTransStatus & " Where OBLInnerType=182 And OrderBillID=" & rs.Rows(i).Item("OrderBillID"), False)
+                Me.G_objService.DB_ExecUpdateSQL("Update SvcOrderBill Set MOut1ID=" & lMyTransStatus & " Where OBLInnerType=" & SysConst.SysOBLInnerType.OrderTMSOrder & " And OrderBillID=" & rs.Rows(i).Item("OrderBillID"), False)
             Next
         End If
     End Sub

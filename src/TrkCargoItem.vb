@@ -63,9 +63,9 @@ Inherits AWTruckBase.TrkCargoItem
         strSQL = ""
         If ClsTTmp.LoadFromDB(lMyTrkCargoItemID) = True Then
             strSQL = "Update TrkCargoItem Set "
-            ' Received counts out-quantities only at the site whose number equals system value
-            ' 26000. ISNULL turns "no rows" into 0 instead of NULL.
-            strSQL = strSQL & "CargoItemGetQty=(Select ISNULL(SUM(StockItemOutQty),0) From TrkStockItem,TrkStock Where TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStock.StockSiteNo='" & G_objService.DB_GetSystemValue(26000) & "' And (TrkStockItem.TrkCargoItemID=" & lMyTrkCargoItemID & ")),"
+            ' Received counts out-quantities only at the customer wait-pick site, a system
+            ' value. ISNULL turns "no rows" into 0 instead of NULL.
+            strSQL = strSQL & "CargoItemGetQty=(Select ISNULL(SUM(StockItemOutQty),0) From TrkStockItem,TrkStock Where TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStock.StockSiteNo='" & G_objService.DB_GetSystemValue(SysConst.AllSysSettingsParaIDConstents.Sys_CustomerWaitPickSiteNo) & "' And (TrkStockItem.TrkCargoItemID=" & lMyTrkCargoItemID & ")),"
             ' Surplus counts in-quantities only from stock with StockSiteType 11.
             strSQL = strSQL & "CargoItemOverQty=(Select ISNULL(SUM(StockItemInQty),0) From TrkStockItem,TrkStock Where TrkStockItem.TrkStockID=TrkStock.TrkStockID And StockSiteType=11 And (TrkStockItem.TrkCargoItemID=" & lMyTrkCargoItemID & ")),"
             ' Damaged count, weight and volume are summed over every site.

@@ -276,8 +276,8 @@ Public Class TrkOrderBill
             oFin.Obj_Acc.ExternalAuthority = 1 '外部权限标志
             ' The rate is looked up for the item's currency at the current time. A negative result
             ' leaves ExchangeRate as cleared.
-            If AWFinMain.FinFee.GetExchRate(G_objService, 0, CInt(clsMakeFee.PriceFeeItems(i).CurrencyType), Now, G_objService.LG_GetParaStr(100)) >= 0 Then
-                oFin.Obj_Acc.ExchangeRate = AWFinMain.FinFee.GetExchRate(G_objService, 0, CInt(clsMakeFee.PriceFeeItems(i).CurrencyType), Now, G_objService.LG_GetParaStr(100))
+            If AWFinMain.FinFee.GetExchRate(G_objService, 0, CInt(clsMakeFee.PriceFeeItems(i).CurrencyType), Now, G_objService.LG_GetParaStr(ParaDefConstants.DepartmentNo)) >= 0 Then
+                oFin.Obj_Acc.ExchangeRate = AWFinMain.FinFee.GetExchRate(G_objService, 0, CInt(clsMakeFee.PriceFeeItems(i).CurrencyType), Now, G_objService.LG_GetParaStr(ParaDefConstants.DepartmentNo))
             End If
 
             If clsMakeFee.PriceFeeItems(i).ProfitCenterNo.Length >= 0 Then
@@ -362,7 +362,7 @@ Public Class TrkOrderBill
                 Return False
             End If
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 5
+                Case Is >= TMSOrderStatus.OrderAcptCommit
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -393,7 +393,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 10
+                Case Is >= TMSOrderStatus.OrderPickStowage
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -411,7 +411,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 15
+                Case Is >= TMSOrderStatus.OrderPickDepart
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -432,7 +432,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 20
+                Case Is >= TMSOrderStatus.OrderPickArri
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -453,7 +453,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 25
+                Case Is >= TMSOrderStatus.OrderPickLoad
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -474,7 +474,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 30
+                Case Is >= TMSOrderStatus.OrderPickOver
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -501,7 +501,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 40
+                Case Is >= TMSOrderStatus.OrderPickStkIn
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -522,7 +522,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 45
+                Case Is >= TMSOrderStatus.OrderLongStowage
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -543,7 +543,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 50
+                Case Is >= TMSOrderStatus.OrderLongDepart
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -564,7 +564,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 55
+                Case Is >= TMSOrderStatus.OrderTransArri
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -585,7 +585,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 60
+                Case Is >= TMSOrderStatus.OrderTransStowage
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -606,7 +606,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 65
+                Case Is >= TMSOrderStatus.OrderTransDepart
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -629,7 +629,7 @@ Public Class TrkOrderBill
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
                 ' Part arrival is refused from 74 upward and full arrival from 75 upward, so full
                 ' arrival can still follow a stored status of 74.
-                Case Is >= 74
+                Case Is >= TMSOrderStatus.OrderLongArriPart
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -650,7 +650,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 75
+                Case Is >= TMSOrderStatus.OrderLongArriAll
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -671,7 +671,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 80
+                Case Is >= TMSOrderStatus.OrderSendStkIn
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -704,7 +704,7 @@ Public Class TrkOrderBill
 
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 85
+                Case Is >= TMSOrderStatus.OrderSendStowage
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -725,7 +725,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 90
+                Case Is >= TMSOrderStatus.OrderSendDepart
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -746,7 +746,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 95
+                Case Is >= TMSOrderStatus.OrderSendArri
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -767,7 +767,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 100
+                Case Is >= TMSOrderStatus.OrderSendUnload
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -788,7 +788,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 105
+                Case Is >= TMSOrderStatus.OrderSendUnloadOver
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -817,7 +817,7 @@ Public Class TrkOrderBill
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
                 ' Partial sign-off is allowed from any status below 199, so it can run repeatedly
                 ' until full sign-off.
-                Case Is >= 199
+                Case Is >= TMSOrderStatus.OrderSendSignPart
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -866,7 +866,7 @@ Public Class TrkOrderBill
 
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 200
+                Case Is >= TMSOrderStatus.OrderSendSignAll
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -887,7 +887,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 205
+                Case Is >= TMSOrderStatus.OrderEndBiz
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -908,7 +908,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 210
+                Case Is >= TMSOrderStatus.OrderEndFin
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -929,7 +929,7 @@ Public Class TrkOrderBill
         oRds = G_objService.DB_ExecSelectSQL(strMySql)
         If oRds.EOF = False Then
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
-                Case Is >= 215
+                Case Is >= TMSOrderStatus.OrderEndOver
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select
@@ -952,7 +952,7 @@ Public Class TrkOrderBill
             Select Case CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))
                 ' Cancel shares EndFin's threshold of 210, so an order can be cancelled from any
                 ' status below 210.
-                Case Is >= 210
+                Case Is >= TMSOrderStatus.OrderEndFin
                     ErrorMessage = "当前状态为" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(G_objService.SB_MyVal(oRds.Fields("StatusOrderBillType").Value))) & ",不可操作!"
                     Return False
             End Select

@@ -43,7 +43,7 @@ Public Class TrkTransBill
         oADOTable = G_objService.DB_ExecSelectSQLTable(sSQL, False)
         ' A vehicle trip at status 35 or above blocks the delete. A lower status, or no trip,
         ' goes on to the full delete.
-        If oADOTable.Rows.Count > 0 AndAlso G_objService.SB_MyVal(oADOTable.Rows(0)("CarBillStatus")) >= 35 Then
+        If oADOTable.Rows.Count > 0 AndAlso G_objService.SB_MyVal(oADOTable.Rows(0)("CarBillStatus")) >= SysConst.TMSCarBillStatus.CarDepart Then
             ErrorMessage = "已经装货完成，不可删除!"
             Return False
         End If
@@ -155,14 +155,14 @@ Public Class TrkTransBill
         ' Only a bill below status 1 can depart. It is set to 1, and the current service time
         ' becomes the departure date.
         If LoadFromDB(lMyTrkTransBillID) = True Then
-            If TransBillStatus >= 1 Then
+            If TransBillStatus >= SysConst.TMSTransBillStatus.StatusDepart Then
                 ErrorMessage = "当前状态错误!"
                 Return False
             End If
 
             Dim sSQL As String
             Dim bResult As Boolean
-            sSQL = "Update TrkTransBill Set TransBillStatus=" & 1 & ",TransDepartDate='" & G_objService.SB_GetTimeNow() & "' Where TrkTransBillID=" & lMyTrkTransBillID
+            sSQL = "Update TrkTransBill Set TransBillStatus=" & SysConst.TMSTransBillStatus.StatusDepart & ",TransDepartDate='" & G_objService.SB_GetTimeNow() & "' Where TrkTransBillID=" & lMyTrkTransBillID
             bResult = G_objService.DB_ExecUpdateSQL(sSQL, False)
             If bResult = True Then
                 ' The log entry is written only after the update succeeds.
@@ -186,13 +186,13 @@ Public Class TrkTransBill
             ' Cancel is allowed only from exactly status 1. The bill goes back to status 0, and
             ' its departure date is reset to 1900-01-01, the value this code uses for not
             ' departed.
-            If Not (TransBillStatus = 1) Then
+            If Not (TransBillStatus = SysConst.TMSTransBillStatus.StatusDepart) Then
                 ErrorMessage = "当前状态错误!"
                 Return False
             End If
             Dim sSQL As String
             Dim bResult As Boolean
-            sSQL = "Update TrkTransBill Set TransBillStatus=" & 0 & ",TransDepartDate='1900-01-01' Where TrkTransBillID=" & lMyTrkTransBillID
+            sSQL = "Update TrkTransBill Set TransBillStatus=" & SysConst.TMSTransBillStatus.StatusInit & ",TransDepartDate='1900-01-01' Where TrkTransBillID=" & lMyTrkTransBillID
             bResult = G_objService.DB_ExecUpdateSQL(sSQL, False)
             If bResult = True Then
                 modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "订单运输取消发车!", OrderBillID, TrkCarBillID, -1, TrkTransBillID)

@@ -43,7 +43,7 @@ Public Class TrkTransItem
                                 " inner join TrkCarBill on TrkCarBill.TrkCarBillID=trktransbill.TrkCarBillID" & _
                                 " where TrkTransItem.TrkTransItemID=" & lMyTrkTransItemID
         Dim trChk As DataTable = Me.G_objService.DB_ExecSelectSQLTable(strSql, False)
-        If trChk.Rows.Count > 0 AndAlso Me.G_objService.SB_MyVal(trChk.Rows(0)("CarBillStatus")) >= 35 Then
+        If trChk.Rows.Count > 0 AndAlso Me.G_objService.SB_MyVal(trChk.Rows(0)("CarBillStatus")) >= SysConst.TMSCarBillStatus.CarDepart Then
             Me.ErrorMessage = "已经装货完成，不可删除!"
             Return False
         Else
