@@ -13,9 +13,6 @@ Public Class SvcTruckBill
     ''' 若为空自动生成提单编码
     ''' </remarks>
     Public Shadows Function SaveToDBTMS() As Boolean
-        Dim intStatus As AWSysBase.SysConst.SysObjStatusConstants
-
-        intStatus = ObjStatus
         '运单的合同编码根据资源不足时的状态再次生成
         If ObjStatus = 0 Then
             If TruckBillCode.Length = 0 Then

@@ -21,7 +21,6 @@ Public Class TrkAccident
         ' changes no rows.
         If LoadFromDB(lMyAccidentID) = True Then
             strSQL = ""
-            strSQL = ""
             strSQL = strSQL & vbCrLf & "Update"
             strSQL = strSQL & vbCrLf & "	TrkAccident"
             strSQL = strSQL & vbCrLf & "Set "
@@ -44,8 +43,6 @@ Public Class TrkAccident
         Return True
     End Function
     Public Function MakeSendAccidentMail(ByVal lMyAccidentID As Integer) As Boolean
-        Dim strSQL As String = ""
-
         If lMyAccidentID <= 0 Then
             ErrorMessage = "异常ID不能为空！"
             Return False

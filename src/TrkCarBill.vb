@@ -24,11 +24,9 @@ Partial Public Class TrkCarBill
                 Me.CarBillBarCode = Me.G_objService.FL_GenerateFlowNo(SysConst.AllConstants.AllFlowConstants.CarBillBarCode, "")
             End If
         End If
-        Dim bRet As Boolean
         ' Totals run after the base save because MakeTotal needs an ID of 1 or more. Its outcome
         ' does not change the returned True.
-        bRet = MyBase.SaveToDB
-        If bRet = True Then
+        If MyBase.SaveToDB() = True Then
             Call MakeTotal(TrkCarBillID)
             Return True
         Else
@@ -401,10 +399,6 @@ Partial Public Class TrkCarBill
 
         If strMyNextSiteNo.Length = 0 Then strMyNextSiteNo = G_objService.LG_GetParaStr(SysConst.LGParaType.LocSiteNo)
 
-        Dim lMyTrkStockDtlID As Integer = -1
-        Dim objT As New TrkStock
-        objT.SetService(Me.G_objService)
-
         Dim lRetTrkCarBillID As Integer = SubMakeCarStockItem(lMyTrkCarBillID, lMyTrkStockItemID, dQty, dWT, dVol)
         ' A returned bill ID of 1 or more counts as success; -1 returns False.
         If lRetTrkCarBillID >= 1 Then
@@ -579,8 +573,6 @@ Partial Public Class TrkCarBill
         Dim rs As ADODB.Recordset = G_objService.DB_ExecSelectSQL(strSQL, False)
         Dim lStatus As Integer
         Dim strSiteNo As String
-
-        Dim lMyType As Integer = 0
 
         If rs.EOF = False Then
             lStatus = G_objService.SB_MyVal(rs.Fields("CarBillStatus").Value)
@@ -1050,7 +1042,6 @@ Partial Public Class TrkCarBill
     ''' </summary>
     Private Sub SubMakeTrace(ByVal oTrace As Object, ByVal lMyTrkCarBillID As Integer, ByVal lMyCarBillStatus As Integer)
         Try
-            Dim rs As Recordset
             Dim objT As AWTruckBase.TrkTrace = oTrace
 
             Dim obj As New AWTruckBase.TrkTrace
@@ -1249,7 +1240,6 @@ Partial Public Class TrkCarBill
         Dim fee As New FinFee
         fee.SetService(Me.G_objService)
         Dim strSQL As String
-        Dim lMyStocksCount As Integer
         Dim i As Integer
 
         '2014-06-28 获取费用模板的分摊
@@ -1276,8 +1266,6 @@ Partial Public Class TrkCarBill
             Return False
         End If
 
-        Dim iStockCount As Integer = -1
-        strSQL = ""
         Dim dt_Stock As DataTable = Nothing
         strSQL = ""
         strSQL += vbCrLf & "Select "
@@ -1305,11 +1293,9 @@ Partial Public Class TrkCarBill
         lReceiptType = -1
         lCarTypeNo = -1
         strFeeGroupNo = ""
-        Dim carbillea As Boolean
         ' If the bill does not load, the fields keep their empty defaults and the carrier check
         ' below refuses.
-        carbillea = LoadFromDB(lMyTrkCarBillID)
-        If carbillea = True Then
+        If LoadFromDB(lMyTrkCarBillID) = True Then
             dCarBillWT = CarTotalWT
             strLinerNo = CarBillLinerNo
             strCustomerNo = TruckCarrierNo
@@ -1336,7 +1322,6 @@ Partial Public Class TrkCarBill
         If dCarBillWT > 0 Then
             strSQL = ""
             Dim dt_FeeGroup As DataTable = Nothing
-            lMyStocksCount = 0
             dSumFeeAmount = 0
             dFeeAmount = 0
             sFeeTypeNo = ""

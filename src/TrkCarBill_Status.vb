@@ -9,15 +9,13 @@ Public Class TrkCarBill_Status
     Public Function MakeCarStowage(ByVal lMyTrkCarBillID As Integer, ByVal lMyStatus As Integer) As Boolean
         Try
             ' Loading first puts the stored CarBillStatus in place for the step order check.
-            Dim bRet As Boolean = Me.LoadFromDB(lMyTrkCarBillID)
-            If bRet = True Then
+            If Me.LoadFromDB(lMyTrkCarBillID) = True Then
                 Dim lMyOldStatus As Integer
                 lMyOldStatus = Me.G_objService.SB_MyVal(Me.CarBillStatus)
                 ' Status must strictly rise. Repeating the current status or stepping back is
                 ' refused with a message showing both values. Skipping steps is allowed, for
                 ' example 30 straight to 80.
-                bRet = lMyOldStatus < lMyStatus
-                If bRet = True Then
+                If lMyOldStatus < lMyStatus Then
                     If lMyStatus = SysConst.TMSCarBillStatus.CarSendSign Then
                         Dim strRunlineSQL As String
                         Dim rsT1 As DataTable
@@ -32,14 +30,11 @@ Public Class TrkCarBill_Status
                         End If
                     End If
                     Dim strSQL As String = ""
-                    Dim rs As DataTable = Nothing
-                    Dim bFlag As Boolean
                     strSQL = "Update TrkCarBill Set CarBillStatus=" & lMyStatus & " Where TrkCarBillID=" & lMyTrkCarBillID
                     ' The bill status is written before the node, stock and trace work, and these
                     ' steps share no transaction. An exception in a later step returns False while
                     ' the new status stays stored.
-                    bFlag = Me.G_objService.DB_ExecUpdateSQL(strSQL, False)
-                    If bFlag = True Then
+                    If Me.G_objService.DB_ExecUpdateSQL(strSQL, False) = True Then
                         '--------------------------生成节点状态---------------------------------------
                         MakeCarNode(lMyTrkCarBillID, lMyStatus)
 
@@ -209,13 +204,11 @@ Public Class TrkCarBill_Status
     ''' change nothing.
     ''' </summary>
     Public Sub UpDateOrderStatus(lMyTrkCarBillID As Integer, ByVal lMyStatus As Integer)
-        Dim strSQL As String = ""
-        Dim rs As DataTable = Nothing
         ' Reloads this object from the database, so field values set on it but not saved are
         ' replaced.
         If Me.LoadFromDB(lMyTrkCarBillID) = True Then
             If Me.CarBillType = SysConst.SysCarBillType.CarBillCountry Then '干线操作
-                Select Case CInt(lMyStatus)
+                Select Case lMyStatus
                     Case SysConst.TMSCarBillStatus.CarBeginLoad
                         Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderPickLoad)
                     Case SysConst.TMSCarBillStatus.CarDepart '发车
@@ -235,7 +228,7 @@ Public Class TrkCarBill_Status
                     Case SysConst.TMSCarBillStatus.CarOver  '回单交付
                 End Select
             ElseIf Me.CarBillType = SysConst.SysCarBillType.CarBillCity Then '短驳操作
-                Select Case CInt(lMyStatus)
+                Select Case lMyStatus
                     Case SysConst.TMSCarBillStatus.CarBeginLoad
                         Call MakeOrderBillInfo(lMyTrkCarBillID, TMSOrderStatus.OrderPickLoad)
                     Case SysConst.TMSCarBillStatus.CarDepart '发车
@@ -330,7 +323,6 @@ Public Class TrkCarBill_Status
     Public Sub MakeOrderBillNode(lMyOrderBillID As Integer, lMyStatus As Integer)
         Dim strSQL As String = ""
         Dim rsT As DataTable = Nothing
-        Dim lOrderNodeID As Integer = -1
         strSQL = "Select OrderNodeID From SvcOrderNode Where OrderBillID=" & lMyOrderBillID
         rsT = Me.G_objService.DB_ExecSelectSQLTable(strSQL, False)
         ' Order node rows are keyed by OrderBillID. MakeCarNode uses rows in the same table keyed
@@ -551,7 +543,6 @@ Public Class TrkCarBill_Status
         End If
         Dim strSQL As String = ""
         Dim rs As DataTable = Nothing
-        Dim strBillID As String = ""
         strSQL = ""
         strSQL = strSQL & vbCrLf & "Select  "
         strSQL = strSQL & vbCrLf & "	TrkTransBill.OrderBillID "

@@ -18,7 +18,6 @@ Inherits AWTruckBase.TrkCargoItem
         Dim clsMy3 As TrkStock
 
         strSQL = "select TrkStockDetailID,TrkStockItemID,TrkStockID from TrkStockDetail where TrkCargoItemID =" & lMyTrkCargoItemID
-        rsMyRecordset = New Recordset
         ' -1 means no detail was found, so the item delete and the total recompute are skipped.
         lSubStockItemID = -1
         Try
@@ -90,8 +89,6 @@ Inherits AWTruckBase.TrkCargoItem
         Dim rsTransItem As Recordset
         Dim strSQL As String
         Dim strLogs As String = ""
-        Dim strRet As String
-        Dim lOrderID As Integer
         Dim clsTmp1 As TrkStockDetail
         Dim clsTmp2 As TrkTransItem
 
@@ -119,9 +116,7 @@ Inherits AWTruckBase.TrkCargoItem
                 Return False
             End If
 
-            strRet = ""
             strSQL = ""
-            lOrderID = OrderBillID
             If bNeedChangeQty = True Then
                 ' Checked only when the count changes. Zero barcodes impose no limit; with 5
                 ' barcodes, a count of 5 passes and 6 fails.

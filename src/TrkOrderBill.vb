@@ -995,7 +995,7 @@ Public Class TrkOrderBill
         ' success.
         If G_objService.DB_ExecUpdateSQL(strMySql) = True Then
             modSysLog.G_MakeLogTMS(G_objService, SysLogType.Log_TMS_OrderBill,
-                                       "订单状态操作至" & G_objService.CO_ConvertToString(AllConstants.SystemValues, CInt(lMyStatus)),
+                                       "订单状态操作至" & G_objService.CO_ConvertToString(AllConstants.SystemValues, lMyStatus),
                                        lMyOrderBillID)
             '20201228更新活动时间
             Dim TypeId As Integer = -1

@@ -46,7 +46,7 @@ Partial Public Class TrkStock
 
 
         ' Any stock item row blocks deletion, even one with zero quantities.
-        strSQL = "Select TrkStockItemID From TrkStockItem Where TrkStockID=" & CStr(lMyTrkStockID)
+        strSQL = "Select TrkStockItemID From TrkStockItem Where TrkStockID=" & lMyTrkStockID
         adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
         If adoRst.EOF = False Then
             ErrorMessage = "站点下有出入库，不可删除!"
@@ -88,7 +88,7 @@ Partial Public Class TrkStock
         ' Any pickup already taken out of the customer wait-pick site for this order blocks the
         ' whole move.
         strSQL = "Select TrkStockItem.TrkStockItemID From TrkStockItem,TrkStock,TrkCargoItem where TrkStockItem.TrkCargoItemID=TrkCargoItem.TrkCargoItemID "
-        strSQL = strSQL & " And TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStockItem.StockItemOutQty>0 And TrkCargoItem.OrderBillID=" & CStr(lMyOrderBillID)
+        strSQL = strSQL & " And TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStockItem.StockItemOutQty>0 And TrkCargoItem.OrderBillID=" & lMyOrderBillID
         strSQL = strSQL & " And TrkStock.StockSiteNo='" & G_objService.DB_GetSystemValue(SysConst.AllSysSettingsParaIDConstents.Sys_CustomerWaitPickSiteNo) & "'"
         adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
         If adoRst.EOF = False Then
@@ -98,7 +98,7 @@ Partial Public Class TrkStock
 
         ' The source rows are the stock items of this order held in the customer wait-pick site.
         strSQL = "Select TrkStockItem.TrkStockItemID,CargoItemQty,CargoItemWT,CargoItemVol From TrkStockItem,TrkStock,TrkCargoItem where TrkStockItem.TrkCargoItemID=TrkCargoItem.TrkCargoItemID "
-        strSQL = strSQL & " And TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkCargoItem.OrderBillID=" & CStr(lMyOrderBillID)
+        strSQL = strSQL & " And TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkCargoItem.OrderBillID=" & lMyOrderBillID
         strSQL = strSQL & " And TrkStock.StockSiteNo='" & G_objService.DB_GetSystemValue(SysConst.AllSysSettingsParaIDConstents.Sys_CustomerWaitPickSiteNo) & "'"
         adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
         If adoRst.EOF = True Then
@@ -140,7 +140,7 @@ Partial Public Class TrkStock
         Dim adoRst As ADODB.Recordset
         Dim strSQL As String
 
-        strSQL = "Select TrkStock.StockSiteNo From TrkStockItem,TrkStock where TrkStockItem.TrkStockID=TrkStock.TrkStockID And (TrkStockItem.TrkStockItemID=" & CStr(lMyTrkStockItemID) & ")"
+        strSQL = "Select TrkStock.StockSiteNo From TrkStockItem,TrkStock where TrkStockItem.TrkStockID=TrkStock.TrkStockID And (TrkStockItem.TrkStockItemID=" & lMyTrkStockItemID & ")"
         adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
         If adoRst.EOF = False Then
             ' Only stock held in the customer wait-pick site may be moved this way. A missing
@@ -210,7 +210,7 @@ Partial Public Class TrkStock
             ' The stock is matched on order and site only, so one TrkStock per order and site is
             ' reused whatever lMyStockType is. A new one gets StockSiteType 0. MakeStkInTransItem
             ' also matches on StockSiteType.
-            strSQL = "Select TrkStockID From TrkStock Where OrderBillID=" & CStr(lOrderBillID) & " And StockSiteNo='" & strMySiteNo.Replace("'", "''") & "'"
+            strSQL = "Select TrkStockID From TrkStock Where OrderBillID=" & lOrderBillID & " And StockSiteNo='" & strMySiteNo.Replace("'", "''") & "'"
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = True Then
                 Dim objTrkStock As New TrkStock
@@ -235,7 +235,7 @@ Partial Public Class TrkStock
                 ' in-details (type 0) add and every other type subtracts. Example: 10 in and 3 out
                 ' give 7, and with a cargo quantity of 12 at most 5 more can be booked in.
                 strSQL = "Select SUM((CASE StockDtlInOutType WHEN 0 THEN StockDtlQty ELSE -StockDtlQty END)) AS TotalQty From TrkStockDetail Where TrkStockID=" _
-                & CStr(lStockID) & " And TrkCargoItemID=" & CStr(lMyStkCargoItemID)
+                & lStockID & " And TrkCargoItemID=" & lMyStkCargoItemID
                 adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
 
                 If dQty > 0 Then
@@ -255,7 +255,7 @@ Partial Public Class TrkStock
             End If
 
             '未入库，不可操作！因为出库件数可能大于货物件数
-            strSQL = "Select TrkStockItemID From TrkStockItem Where StockItemStkType=" & CStr(lMyStockType) & " And TrkCargoItemID=" & CStr(lTrkCargoItemID) & " And TrkStockID=" & CStr(lStockID)
+            strSQL = "Select TrkStockItemID From TrkStockItem Where StockItemStkType=" & lMyStockType & " And TrkCargoItemID=" & lTrkCargoItemID & " And TrkStockID=" & lStockID
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = True Then
                 Dim objTrkStockItem As New TrkStockItem
@@ -343,7 +343,7 @@ Partial Public Class TrkStock
             ' stock rows. Because of the inner join, only trans bills whose order already has a
             ' TrkStock are booked, even for a whole car.
             strSQL = "Select Distinct TrkTransBill.TrkTransBillID From TrkTransBill,SvcOrderBill,TrkStock Where TrkTransBill.OrderBillID=SvcOrderBill.OrderBillID"
-            strSQL = strSQL & " And SvcOrderBill.OrderBillID=TrkStock.OrderBillID And (TrkTransBill.TrkCarBillID=" & CStr(lMyTrkCarBillID) & ")"
+            strSQL = strSQL & " And SvcOrderBill.OrderBillID=TrkStock.OrderBillID And (TrkTransBill.TrkCarBillID=" & lMyTrkCarBillID & ")"
             ' lOpType 0 narrows the set to orders that already have stock at this site. Any other
             ' value takes every trans bill of the car.
             If lOpType = 0 Then strSQL = strSQL & " And TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "'"
@@ -351,7 +351,7 @@ Partial Public Class TrkStock
             Do While adoRst.EOF = False
                 ' Failures are only logged, and the method returns True once the car bill loads.
                 If MakeStkInTransBill(strMySiteNo, lMyStockType, adoRst.Fields("TrkTransBillID").Value) = False Then
-                    G_objService.Sys_WriteDebug("MakeStkInCarBill", ErrorMessage & " TrkCarBillID=" & CStr(lMyTrkCarBillID))
+                    G_objService.Sys_WriteDebug("MakeStkInCarBill", ErrorMessage & " TrkCarBillID=" & lMyTrkCarBillID)
                 End If
                 adoRst.MoveNext()
             Loop
@@ -380,7 +380,7 @@ Partial Public Class TrkStock
         If objTrkTransBill.LoadFromDB(lMyTrkTransBillID) = True Then
             ' Only lines still in transit, where the transport quantity is above the arrived
             ' quantity, are booked.
-            strSQL = "Select TrkTransItemID,SubDepNo From TrkTransItem,TrkTransBill,SvcOrderBill Where (TransItemQty-TransArriQty)>0 And TrkTransItem.TrkTransBillID=" & CStr(lMyTrkTransBillID)
+            strSQL = "Select TrkTransItemID,SubDepNo From TrkTransItem,TrkTransBill,SvcOrderBill Where (TransItemQty-TransArriQty)>0 And TrkTransItem.TrkTransBillID=" & lMyTrkTransBillID
             strSQL = strSQL & " And TrkTransItem.TrkTransBillID=TrkTransBill.TrkTransBillID And TrkTransBill.OrderBillID=SvcOrderBill.OrderBillID"
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = True Then
@@ -401,7 +401,7 @@ Partial Public Class TrkStock
                 ' Passing -1 for quantity, weight and volume books the full in-transit remainder
                 ' with shared weight and volume.
                 If MakeStkInTransItem(strMySiteNo, lMyStockType, adoRst.Fields("TrkTransItemID").Value, -1, -1, -1, 0, 0, 0) = False Then
-                    G_objService.Sys_WriteDebug("MakeStkInTransBill", ErrorMessage & " TransBillID=" & CStr(lMyTrkTransBillID))
+                    G_objService.Sys_WriteDebug("MakeStkInTransBill", ErrorMessage & " TransBillID=" & lMyTrkTransBillID)
                 End If
                 adoRst.MoveNext()
             Loop
@@ -466,7 +466,7 @@ Partial Public Class TrkStock
                 Return False
             End If
             '获得件重比
-            strSQL1 = "Select TrkCargoItem.OrderBillID,TrkCargoItem.TrkCargoItemID,CargoItemPerWT,CargoItemPerVol,SvcOrderBill.ClassNo,SvcOrderBill.SubDepNo From TrkCargoItem,SvcOrderBill Where TrkCargoItem.OrderBillID=SvcOrderBill.OrderBillID And TrkCargoItemID=" & CStr(objTrkTransItem.TrkCargoItemID)
+            strSQL1 = "Select TrkCargoItem.OrderBillID,TrkCargoItem.TrkCargoItemID,CargoItemPerWT,CargoItemPerVol,SvcOrderBill.ClassNo,SvcOrderBill.SubDepNo From TrkCargoItem,SvcOrderBill Where TrkCargoItem.OrderBillID=SvcOrderBill.OrderBillID And TrkCargoItemID=" & objTrkTransItem.TrkCargoItemID
             adoRst1 = G_objService.DB_ExecSelectSQL(strSQL1, False)
             If adoRst1.EOF = True Then
                 ErrorMessage = "未找到对应订单，数据错误!"
@@ -485,7 +485,7 @@ Partial Public Class TrkStock
             lStockItemID = -1
             ' Unlike SubMakeStkInCargoItem, the stock type is part of the key here, so the same
             ' order and site can hold one TrkStock per stock type.
-            strSQL = "Select TrkStockID From TrkStock Where OrderBillID=" & CStr(lOrderBillID) & " And StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And StockSiteType=" & CStr(lMyStockType)
+            strSQL = "Select TrkStockID From TrkStock Where OrderBillID=" & lOrderBillID & " And StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And StockSiteType=" & lMyStockType
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = True Then
                 Dim objTrkStock As New TrkStock
@@ -505,7 +505,7 @@ Partial Public Class TrkStock
             End If
 
             '未入库，不可操作！因为出库件数可能大于货物件数
-            strSQL = "Select TrkStockItemID From TrkStockItem Where StockItemStkType=" & CStr(lMyStockType) & " And TrkCargoItemID=" & CStr(lTrkCargoItemID) & " And TrkStockID=" & CStr(lStockID)
+            strSQL = "Select TrkStockItemID From TrkStockItem Where StockItemStkType=" & lMyStockType & " And TrkCargoItemID=" & lTrkCargoItemID & " And TrkStockID=" & lStockID
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = True Then
                 Dim objTrkStockItem As New TrkStockItem
@@ -570,7 +570,6 @@ Partial Public Class TrkStock
     ''' <returns>True: 成功; False: 失败</returns>
     ''' <remarks></remarks>
     Public Function MakeStkInTransBillCancel(lMyStkTransBillID As Integer) As Boolean
-        Dim lStockQty As Decimal = 0
         Dim strStockSiteNo As String = ""
 
         If lMyStkTransBillID < 1 Then
@@ -582,9 +581,8 @@ Partial Public Class TrkStock
         objTrkTransBill.SetService(G_objService)
         If objTrkTransBill.LoadFromDB(lMyStkTransBillID) = True Then
             Dim strSQL As String = "Select TrkStockDetail.TrkStockDetailID,TrkStock.StockSiteNo,TrkTransItem.TransArriQty,(TrkStockItem.StockItemInQty-TrkStockItem.StockItemOutQty) AS StkQty From TrkStockItem,TrkStock,TrkStockDetail,TrkTransItem Where TrkStockItem.TrkStockID=TrkStock.TrkStockID "
-            strSQL = strSQL & " And TrkStockItem.TrkStockItemID=TrkStockDetail.TrkStockItemID And TrkStockDetail.TrkTransItemID=TrkTransItem.TrkTransItemID And TrkStockDetail.StockDtlInOutType=0 And (TrkTransItem.TrkTransBillID=" & CStr(lMyStkTransBillID) & ")"
-            Dim adoRst As New ADODB.Recordset
-            adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
+            strSQL = strSQL & " And TrkStockItem.TrkStockItemID=TrkStockDetail.TrkStockItemID And TrkStockDetail.TrkTransItemID=TrkTransItem.TrkTransItemID And TrkStockDetail.StockDtlInOutType=0 And (TrkTransItem.TrkTransBillID=" & lMyStkTransBillID & ")"
+            Dim adoRst As ADODB.Recordset = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = False Then
                 strStockSiteNo = G_objService.SB_MyTrim(adoRst.Fields("StockSiteNo").Value)
             Else
@@ -615,13 +613,13 @@ Partial Public Class TrkStock
                 ' A failed delete is only logged. The method still returns True, and the log line
                 ' below is still written.
                 If objStkDtl.Delete(G_objService.SB_MyVal(adoRst.Fields("TrkStockDetailID").Value)) = False Then
-                    G_objService.Sys_WriteDebug("MakeStkInTransBillCancel", objStkDtl.ErrorMessage & " TrkStockDetailID=" & CStr(G_objService.SB_MyVal(adoRst.Fields("TrkStockDetailID").Value)))
+                    G_objService.Sys_WriteDebug("MakeStkInTransBillCancel", objStkDtl.ErrorMessage & " TrkStockDetailID=" & G_objService.SB_MyVal(adoRst.Fields("TrkStockDetailID").Value))
                 End If
                 adoRst.MoveNext()
             Loop
 
             ' The log shows the bill totals, not the amounts actually removed.
-            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "订单取消到达入库,件=" & CStr(objTrkTransBill.TransBillQty) & " 重=" & CStr(objTrkTransBill.TransBillWT) & " 体=" & CStr(objTrkTransBill.TransBillVol), objTrkTransBill.OrderBillID, objTrkTransBill.TrkCarBillID, -1, -1)
+            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "订单取消到达入库,件=" & objTrkTransBill.TransBillQty & " 重=" & objTrkTransBill.TransBillWT & " 体=" & objTrkTransBill.TransBillVol, objTrkTransBill.OrderBillID, objTrkTransBill.TrkCarBillID, -1, -1)
             Return True
         Else
             Return False
@@ -648,7 +646,7 @@ Partial Public Class TrkStock
         objTrkTransItem.SetService(G_objService)
         If objTrkTransItem.LoadFromDB(lMyStkTransItemID) = True Then
             Dim strSQL As String = "Select TrkStock.OrderBillID,TrkStockDetail.TrkStockDetailID,TrkStock.StockSiteNo,(TrkStockItem.StockItemInQty-TrkStockItem.StockItemOutQty) AS StkQty From TrkStockItem,TrkStock,TrkStockDetail Where TrkStockItem.TrkStockID=TrkStock.TrkStockID "
-            strSQL = strSQL & " And TrkStockItem.TrkStockItemID=TrkStockDetail.TrkStockItemID And TrkStockDetail.StockDtlInOutType=0 And (TrkStockDetail.TrkTransItemID=" & CStr(lMyStkTransItemID) & ")"
+            strSQL = strSQL & " And TrkStockItem.TrkStockItemID=TrkStockDetail.TrkStockItemID And TrkStockDetail.StockDtlInOutType=0 And (TrkStockDetail.TrkTransItemID=" & lMyStkTransItemID & ")"
             Dim adoRst As New ADODB.Recordset
             ' A static cursor lets the MoveFirst below rewind after the check loop.
             G_objService.DB_GetRecordSet(adoRst, strSQL, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly, -1)
@@ -680,11 +678,11 @@ Partial Public Class TrkStock
             objStkDtl.SetService(G_objService)
             Do While adoRst.EOF = False
                 If objStkDtl.Delete(G_objService.SB_MyVal(adoRst.Fields("TrkStockDetailID").Value)) = False Then
-                    G_objService.Sys_WriteDebug("MakeStkInTransItemCancel", objStkDtl.ErrorMessage & " TrkStockDetailID=" & CStr(G_objService.SB_MyVal(adoRst.Fields("TrkStockDetailID").Value)))
+                    G_objService.Sys_WriteDebug("MakeStkInTransItemCancel", objStkDtl.ErrorMessage & " TrkStockDetailID=" & G_objService.SB_MyVal(adoRst.Fields("TrkStockDetailID").Value))
                 End If
                 adoRst.MoveNext()
             Loop
-            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "货物取消配载,件=" & CStr(objTrkTransItem.TransItemQty) & " 重=" & CStr(objTrkTransItem.TransItemWT) & " 体=" & CStr(objTrkTransItem.TransItemVol), lOrderBillID, modTMS.SubGetTransItemCarBillID(G_objService, lMyStkTransItemID), -1, -1)
+            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "货物取消配载,件=" & objTrkTransItem.TransItemQty & " 重=" & objTrkTransItem.TransItemWT & " 体=" & objTrkTransItem.TransItemVol, lOrderBillID, modTMS.SubGetTransItemCarBillID(G_objService, lMyStkTransItemID), -1, -1)
             Return True
         Else
             Return False
@@ -764,7 +762,7 @@ Partial Public Class TrkStock
             objTrkStockItem1.SetService(G_objService)
             ' The target item is found or created under the same stock and cargo item with the new
             ' type.
-            strSQL = "Select TrkStockItemID From TrkStockItem Where StockItemStkType=" & CStr(lNewStkType) & " And TrkCargoItemID=" & CStr(objTrkStockItem.TrkCargoItemID) & " And TrkStockID=" & CStr(objTrkStockItem.TrkStockID)
+            strSQL = "Select TrkStockItemID From TrkStockItem Where StockItemStkType=" & lNewStkType & " And TrkCargoItemID=" & objTrkStockItem.TrkCargoItemID & " And TrkStockID=" & objTrkStockItem.TrkStockID
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = True Then
                 objTrkStockItem1.TrkStockID = objTrkStockItem.TrkStockID
@@ -780,7 +778,7 @@ Partial Public Class TrkStock
 
             strNewStockType = "转换仓库类型，从" & G_objService.CO_ConvertToString(SysConst.AllConstants.CONST_TRK_STOCKITEMTYPE, objTrkStockItem.StockItemStkType) _
                             & "到" & G_objService.CO_ConvertToString(SysConst.AllConstants.CONST_TRK_STOCKITEMTYPE, lNewStkType) _
-                            & " 件=" & CStr(dQty) & " 重=" & CStr(dWT) & " 体=" & CStr(dVol) & "(TrkStockItemID=" & CStr(lMyTrkStockItemID) & ")"
+                            & " 件=" & dQty & " 重=" & dWT & " 体=" & dVol & "(TrkStockItemID=" & lMyTrkStockItemID & ")"
             ' This is logged before the in-detail is saved.
             modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, strNewStockType, modTMS.SubGetStockItemOBLID(G_objService, lMyTrkStockItemID), -1, -1, -1)
 
@@ -837,9 +835,9 @@ Partial Public Class TrkStock
 
         strSQL = "Select TrkStockItem.TrkStockItemID,CargoItemQty,CargoItemWT,CargoItemVol,"
         ' InQty and OutQty are read per cargo item from its stock item at this site.
-        strSQL = strSQL & "(Select StockItemInQty From TrkStockItem,TrkStock where TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStock.OrderBillID =" & CStr(lMyOrderBillID) & " And TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And TrkStockItem.TrkCargoItemID=TrkCargoItem.TrkCargoItemID) AS InQty,"
-        strSQL = strSQL & "(Select StockItemOutQty From TrkStockItem,TrkStock where TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStock.OrderBillID =" & CStr(lMyOrderBillID) & " And TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And TrkStockItem.TrkCargoItemID=TrkCargoItem.TrkCargoItemID) AS OutQty"
-        strSQL = strSQL & " From TrkCargoItem,TrkStockItem,TrkStock Where TrkCargoItem.OrderBillID=" & CStr(lMyOrderBillID) & " And TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "'"
+        strSQL = strSQL & "(Select StockItemInQty From TrkStockItem,TrkStock where TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStock.OrderBillID =" & lMyOrderBillID & " And TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And TrkStockItem.TrkCargoItemID=TrkCargoItem.TrkCargoItemID) AS InQty,"
+        strSQL = strSQL & "(Select StockItemOutQty From TrkStockItem,TrkStock where TrkStockItem.TrkStockID=TrkStock.TrkStockID And TrkStock.OrderBillID =" & lMyOrderBillID & " And TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And TrkStockItem.TrkCargoItemID=TrkCargoItem.TrkCargoItemID) AS OutQty"
+        strSQL = strSQL & " From TrkCargoItem,TrkStockItem,TrkStock Where TrkCargoItem.OrderBillID=" & lMyOrderBillID & " And TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "'"
         strSQL = strSQL & " And TrkCargoItem.TrkCargoItemID=TrkStockItem.TrkCargoItemID And TrkStockItem.TrkStockID=TrkStock.TrkStockID"
         adoRst = New ADODB.Recordset
         G_objService.DB_GetRecordSet(adoRst, strSQL, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockReadOnly, -1)
@@ -875,7 +873,7 @@ Partial Public Class TrkStock
                         G_objService.SB_MyVal(adoRst.Fields("CargoItemQty").Value), _
                         G_objService.SB_MyVal(adoRst.Fields("CargoItemWT").Value), _
                         G_objService.SB_MyVal(adoRst.Fields("CargoItemVol").Value)) = False Then
-                    G_objService.Sys_WriteDebug("MakeStkOutOrderBillSeft", ErrorMessage & " TrkStockItemID=" & CStr(G_objService.SB_MyVal(adoRst.Fields("TrkStockItemID").Value)))
+                    G_objService.Sys_WriteDebug("MakeStkOutOrderBillSeft", ErrorMessage & " TrkStockItemID=" & G_objService.SB_MyVal(adoRst.Fields("TrkStockItemID").Value))
                 End If
                 adoRst.MoveNext()
             Loop
@@ -898,7 +896,7 @@ Partial Public Class TrkStock
         If SubMakeStkOutStockItemSeft(lMyTrkStockItemID, dQty, dWT, dVol, G_objService.DB_GetSystemValue(SysConst.AllSysSettingsParaIDConstents.Sys_CustomerWaitDeliverySiteNo), 0) = True Then
             ' This is logged only on success. The target is always the customer wait-delivery site
             ' with stock type 0.
-            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "货物自提,件=" & CStr(dQty) & " 重=" & CStr(dWT) & " 体=" & CStr(dVol), modTMS.SubGetStockItemOBLID(G_objService, lMyTrkStockItemID), -1, -1, -1)
+            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "货物自提,件=" & dQty & " 重=" & dWT & " 体=" & dVol, modTMS.SubGetStockItemOBLID(G_objService, lMyTrkStockItemID), -1, -1, -1)
             Return True
         Else
             Return False
@@ -926,7 +924,7 @@ Partial Public Class TrkStock
         ' A blank site is taken from the order's SubDepNo and also written to this object's
         ' StockSiteNo.
         If strMySiteNo.Length = 0 Then
-            strSQL = "Select SubDepNo From SvcOrderBill Where SvcOrderBill.OrderBillID=" & CStr(lMyOrderBillID)
+            strSQL = "Select SubDepNo From SvcOrderBill Where SvcOrderBill.OrderBillID=" & lMyOrderBillID
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = False Then
                 strMySiteNo = G_objService.SB_MyTrim(adoRst.Fields("SubDepNo").Value)
@@ -940,7 +938,7 @@ Partial Public Class TrkStock
 
         ' The lookup is by site and order only. The stock type is used only when a new TrkStock is
         ' created.
-        strSQL = "Select TrkStock.TrkStockID From TrkStock Where TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And TrkStock.OrderBillID=" & CStr(lMyOrderBillID)
+        strSQL = "Select TrkStock.TrkStockID From TrkStock Where TrkStock.StockSiteNo='" & strMySiteNo.Replace("'", "''") & "' And TrkStock.OrderBillID=" & lMyOrderBillID
         adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
         If adoRst.EOF = True Then
             Dim objTrkStock As New TrkStock
@@ -997,8 +995,7 @@ Partial Public Class TrkStock
             ' the first row decides which path is taken below.
             strSQL = "Select TrkTransItem.TrkTransBillID,TrkStockDetail.TrkTransItemID,TrkStockDetail.TrkStockDetailID,FromStockDetailID,(StockItemInQty-StockItemOutQty) AS StkQty,StockDtlQty "
             strSQL = strSQL & " From TrkStockDetail LEFT JOIN TrkTransItem ON TrkStockDetail.TrkTransItemID=TrkTransItem.TrkTransItemID,TrkStockItem"
-            strSQL = strSQL & " Where TrkStockDetail.TrkStockItemID=TrkStockItem.TrkStockItemID And StockDtlInOutType=0 And (TrkStockDetail.TrkStockID=" & CStr(lMyStkStockID) & ") Order By TrkTransItem.TrkTransBillID"
-            adoRst = New ADODB.Recordset
+            strSQL = strSQL & " Where TrkStockDetail.TrkStockItemID=TrkStockItem.TrkStockItemID And StockDtlInOutType=0 And (TrkStockDetail.TrkStockID=" & lMyStkStockID & ") Order By TrkTransItem.TrkTransBillID"
             adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
             If adoRst.EOF = True Then
                 ErrorMessage = "未入库，不可操作！"
@@ -1063,7 +1060,7 @@ Partial Public Class TrkStock
         Dim strSQL As String
 
         strSQL = "Select TrkStockDetail.TrkTransItemID,TrkStockDetail.TrkStockDetailID,FromStockDetailID,(StockItemInQty-StockItemOutQty) AS StkQty,StockDtlQty,StockDtlWT,StockDtlVol,StockDtlInOutType,TrkStock.OrderBillID From TrkStockDetail,TrkStockItem,TrkStock " _
-                & "Where TrkStockDetail.TrkStockItemID=TrkStockItem.TrkStockItemID And TrkStockItem.TrkStockID=TrkStock.TrkStockID And (TrkStockDetail.TrkStockDetailID=" & CStr(lMyStkStockDetailID) & ")"
+                & "Where TrkStockDetail.TrkStockItemID=TrkStockItem.TrkStockItemID And TrkStockItem.TrkStockID=TrkStock.TrkStockID And (TrkStockDetail.TrkStockDetailID=" & lMyStkStockDetailID & ")"
         adoRst = G_objService.DB_ExecSelectSQL(strSQL, False)
         If adoRst.EOF = True Then
             ErrorMessage = "数据错误！"
@@ -1096,11 +1093,11 @@ Partial Public Class TrkStock
         Else
             ' Plain self-delivered details have no source, so this branch only writes a debug line
             ' and the cancel goes on.
-            G_objService.Sys_WriteDebug("MakeStkInStockDetailSeftCancel", "删除TrkStockDetail对应的FromStockDetailID错误，StkStockDetailID=" & CStr(lMyStkStockDetailID))
+            G_objService.Sys_WriteDebug("MakeStkInStockDetailSeftCancel", "删除TrkStockDetail对应的FromStockDetailID错误，StkStockDetailID=" & lMyStkStockDetailID)
         End If
 
         If objStkDtl.Delete(G_objService.SB_MyVal(adoRst.Fields("TrkStockDetailID").Value)) = True Then
-            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "自送/自提货物入库取消,件=" & CStr(G_objService.SB_MyVal(adoRst.Fields("StockDtlQty").Value)) & " 重=" & CStr(G_objService.SB_MyVal(adoRst.Fields("StockDtlWT").Value)) & " 体=" & CStr(G_objService.SB_MyVal(adoRst.Fields("StockDtlVol").Value)), CInt(G_objService.SB_MyVal(adoRst.Fields("OrderBillID").Value)), -1, -1, -1)
+            modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "自送/自提货物入库取消,件=" & G_objService.SB_MyVal(adoRst.Fields("StockDtlQty").Value) & " 重=" & G_objService.SB_MyVal(adoRst.Fields("StockDtlWT").Value) & " 体=" & G_objService.SB_MyVal(adoRst.Fields("StockDtlVol").Value), CInt(G_objService.SB_MyVal(adoRst.Fields("OrderBillID").Value)), -1, -1, -1)
             Return True
         Else
             ErrorMessage = objStkDtl.ErrorMessage

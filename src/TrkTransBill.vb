@@ -63,7 +63,6 @@ Public Class TrkTransBill
             '删除TrkTransItem
             '1. 先逐条删除明细，以便可以处理运输到货中的子项. 
             sSQL = "Select TrkTransItemID,TransArriQty From TrkTransItem Where (TrkTransBillID=" & lMyTrkTransBillID & ")"
-            oTrkTransItemRst = New ADODB.Recordset
             oTrkTransItemRst = G_objService.DB_ExecSelectSQL(sSQL, False)
             ' Each line is deleted through TrkTransItem.Delete rather than by one SQL delete, so
             ' the per-line handling runs. The first failure stops the loop and keeps the bill, but
@@ -93,7 +92,6 @@ Public Class TrkTransBill
 
                     '更新车辆的状态为未发车，当且仅当最后一个订单删除的时候，才更新状态! 
                     sSQLSource = "select TrkTransBillID from TrkTransBill where TrkCarBillID=" & nTrkCarBillID
-                    oDataSetSource = Nothing
                     oDataSetSource = G_objService.DB_ExecSelectSQLTable(sSQLSource, False)
                     If oDataSetSource.Rows.Count = 0 Then
                         G_objService.DB_ExecUpdateSQL("update TrkCarBill set CarBillStatus=0 where TrkCarBillID=" & nTrkCarBillID, False)
@@ -161,10 +159,8 @@ Public Class TrkTransBill
             End If
 
             Dim sSQL As String
-            Dim bResult As Boolean
             sSQL = "Update TrkTransBill Set TransBillStatus=" & SysConst.TMSTransBillStatus.StatusDepart & ",TransDepartDate='" & G_objService.SB_GetTimeNow() & "' Where TrkTransBillID=" & lMyTrkTransBillID
-            bResult = G_objService.DB_ExecUpdateSQL(sSQL, False)
-            If bResult = True Then
+            If G_objService.DB_ExecUpdateSQL(sSQL, False) = True Then
                 ' The log entry is written only after the update succeeds.
                 modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "订单运输发车!", OrderBillID, TrkCarBillID, -1, TrkTransBillID)
                 Return True
@@ -191,10 +187,8 @@ Public Class TrkTransBill
                 Return False
             End If
             Dim sSQL As String
-            Dim bResult As Boolean
             sSQL = "Update TrkTransBill Set TransBillStatus=" & SysConst.TMSTransBillStatus.StatusInit & ",TransDepartDate='1900-01-01' Where TrkTransBillID=" & lMyTrkTransBillID
-            bResult = G_objService.DB_ExecUpdateSQL(sSQL, False)
-            If bResult = True Then
+            If G_objService.DB_ExecUpdateSQL(sSQL, False) = True Then
                 modSysLog.G_MakeLogTMS(G_objService, modSysLog.SysLogType.Log_TMS_OrderBill, "订单运输取消发车!", OrderBillID, TrkCarBillID, -1, TrkTransBillID)
                 Return True
             Else

@@ -66,8 +66,7 @@ Public Class TrkTransItem
         strSql &= vbCrLf & "    And TrkStockDetail.StockDtlInOutType=0"
         strSql &= vbCrLf & "    Inner Join TrkStock On TrkStockItem.TrkStockID=TrkStock.TrkStockID"
         strSql &= vbCrLf & "Where TrkTransItemID=" & lMyTrkTransItemID
-        Dim rsChk As New ADODB.Recordset
-        rsChk = Me.G_objService.DB_ExecSelectSQL(strSql)
+        Dim rsChk As ADODB.Recordset = Me.G_objService.DB_ExecSelectSQL(strSql)
         If Not rsChk.EOF Then
             Dim cTrkStock As New TrkStock()
             cTrkStock.SetService(Me.G_objService)
