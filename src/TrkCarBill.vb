@@ -114,12 +114,12 @@ Partial Public Class TrkCarBill
             ' excluded by the join condition.
             strSQL += vbCrLf & "for xml path ('')"
 
-            Dim dtCarBillItemItem As DataTable = Nothing
+            Dim dtSealCode As DataTable = Nothing
 
-            dtCarBillItemItem = G_objService.DB_ExecSelectSQLTable(strSQL, False)
-            If dtCarBillItemItem.Rows.Count > 0 Then
+            dtSealCode = G_objService.DB_ExecSelectSQLTable(strSQL, False)
+            If dtSealCode.Rows.Count > 0 Then
                 ' Quotes are doubled because the value goes into a SQL literal.
-                G_objService.DB_ExecUpdateSQL("Update TrkCarBill set CarSealCode='" & Replace(G_objService.SB_MyTrim(dtCarBillItemItem.Rows(0).Item(0)), "'", "''") & "' Where TrkCarBillID=" & lMyTrkCarBillID, False)
+                G_objService.DB_ExecUpdateSQL("Update TrkCarBill set CarSealCode='" & Replace(G_objService.SB_MyTrim(dtSealCode.Rows(0).Item(0)), "'", "''") & "' Where TrkCarBillID=" & lMyTrkCarBillID, False)
             End If
 
         End If
@@ -205,36 +205,36 @@ Partial Public Class TrkCarBill
                 ' order on the same car bill reuses it.
                 rsA = G_objService.DB_ExecSelectSQL(strSQL, False)
                 If rsA.EOF Then
-                    Dim objY As New TrkTransBill
-                    objY.SetService(Me.G_objService)
-                    objY.OrderBillID = lMyOrderBillID
-                    objY.TrkCarBillID = lMyTrkCarBillID
-                    objY.TransBillType = SysConst.TMSTransBillType.TransFromStock
-                    objY.TransSiteNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.LocSiteNo)
-                    objY.MakingDate = Now()
-                    objY.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
+                    Dim objTransBill As New TrkTransBill
+                    objTransBill.SetService(Me.G_objService)
+                    objTransBill.OrderBillID = lMyOrderBillID
+                    objTransBill.TrkCarBillID = lMyTrkCarBillID
+                    objTransBill.TransBillType = SysConst.TMSTransBillType.TransFromStock
+                    objTransBill.TransSiteNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.LocSiteNo)
+                    objTransBill.MakingDate = Now()
+                    objTransBill.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
 
-                    Dim obja As TrkCarBill = New TrkCarBill
-                    obja.SetService(Me.G_objService)
+                    Dim objCarBill As TrkCarBill = New TrkCarBill
+                    objCarBill.SetService(Me.G_objService)
 
-                    If obja.LoadFromDB(lMyTrkCarBillID) Then
+                    If objCarBill.LoadFromDB(lMyTrkCarBillID) Then
                         ' On an AirFlight bill, site type 10 gives RecTruck and a Dept site gives
                         ' TransToTruck, while other site types keep TransFromStock. Any other bill
                         ' type gives OrderReturn. TransFromStock also stays when the car bill does
                         ' not load.
-                        If obja.CarBillType = SysConst.TMSCarBillType.AirFlight Then
+                        If objCarBill.CarBillType = SysConst.TMSCarBillType.AirFlight Then
                             If lMySiteType = 10 Then
-                                objY.TransBillType = SysConst.TMSTransBillType.RecTruck
+                                objTransBill.TransBillType = SysConst.TMSTransBillType.RecTruck
                             ElseIf lMySiteType = SysConst.TMSStockSiteType.Dept Then
-                                objY.TransBillType = SysConst.TMSTransBillType.TransToTruck
+                                objTransBill.TransBillType = SysConst.TMSTransBillType.TransToTruck
                             End If
                         Else
-                            objY.TransBillType = SysConst.TMSTransBillType.OrderReturn
+                            objTransBill.TransBillType = SysConst.TMSTransBillType.OrderReturn
                         End If
                     End If
 
-                    objY.SaveToDB()
-                    lMyTrkTransBillID = objY.TrkTransBillID
+                    objTransBill.SaveToDB()
+                    lMyTrkTransBillID = objTransBill.TrkTransBillID
                 Else
                     lMyTrkTransBillID = G_objService.SB_MyVal(rsA.Fields("TrkTransBillID").Value)
                 End If
@@ -245,38 +245,38 @@ Partial Public Class TrkCarBill
                 rsA = G_objService.DB_ExecSelectSQL(strSQL, False)
                 If rsA.EOF Then
 
-                    Dim objY As New TrkTransItem
-                    objY.SetService(Me.G_objService)
-                    objY.TrkTransBillID = lMyTrkTransBillID
-                    objY.TrkCargoItemID = obj.TrkCargoItemID
-                    objY.MakingDate = Now()
-                    objY.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
-                    objY.SaveToDB()
-                    lMyTrkTransItemID = objY.TrkTransItemID
+                    Dim objTransItem As New TrkTransItem
+                    objTransItem.SetService(Me.G_objService)
+                    objTransItem.TrkTransBillID = lMyTrkTransBillID
+                    objTransItem.TrkCargoItemID = obj.TrkCargoItemID
+                    objTransItem.MakingDate = Now()
+                    objTransItem.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
+                    objTransItem.SaveToDB()
+                    lMyTrkTransItemID = objTransItem.TrkTransItemID
                 Else
                     lMyTrkTransItemID = G_objService.SB_MyVal(rsA.Fields("TrkTransItemID").Value)
                 End If
 
                 'Create StockDetail
-                Dim obja1 As New TrkStockDetail
-                obja1.SetService(Me.G_objService)
+                Dim objStockDtl As New TrkStockDetail
+                objStockDtl.SetService(Me.G_objService)
                 strSQL = "Select TrkStockDetailID From TrkStockDetail Where StockDtlInOutType=" & SysConst.TMSStockDtlType.OutStock & " And TrkCargoItemID=" & obj.TrkCargoItemID & " And TrkTransItemID=" & lMyTrkTransItemID & " And TrkStockItemID=" & lMyTrkStockItemID
                 ' There is one out-stock detail per cargo item, trans item and stock item. A
                 ' repeat call loads the existing detail and adds to it instead of writing a second
                 ' row.
                 rsA = G_objService.DB_ExecSelectSQL(strSQL, False)
                 If rsA.EOF Then
-                    obja1.TrkTransItemID = lMyTrkTransItemID
-                    obja1.TrkCargoItemID = obj.TrkCargoItemID
-                    obja1.TrkStockItemID = lMyTrkStockItemID
-                    obja1.TrkStockID = obj.TrkStockID
-                    obja1.StockDtlInOutType = SysConst.TMSStockDtlType.OutStock
-                    obja1.StockDtlType = obj.StockItemStkType
-                    obja1.StockCvtFlag = SysConst.TMSStockCvtFlag.CvtNo '不是转单的
-                    obja1.MakingDate = Now()
-                    obja1.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
+                    objStockDtl.TrkTransItemID = lMyTrkTransItemID
+                    objStockDtl.TrkCargoItemID = obj.TrkCargoItemID
+                    objStockDtl.TrkStockItemID = lMyTrkStockItemID
+                    objStockDtl.TrkStockID = obj.TrkStockID
+                    objStockDtl.StockDtlInOutType = SysConst.TMSStockDtlType.OutStock
+                    objStockDtl.StockDtlType = obj.StockItemStkType
+                    objStockDtl.StockCvtFlag = SysConst.TMSStockCvtFlag.CvtNo '不是转单的
+                    objStockDtl.MakingDate = Now()
+                    objStockDtl.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
                 Else
-                    obja1.LoadFromDB(rsA.Fields("TrkStockDetailID").Value)
+                    objStockDtl.LoadFromDB(rsA.Fields("TrkStockDetailID").Value)
                 End If
 
                 ' Take StockItemInQty 10, InWT 500 and InVol 2. dWT 100 with dQty -1 gives dQty 2.
@@ -292,10 +292,10 @@ Partial Public Class TrkCarBill
                 If dVol < 0 And obj.StockItemInQty > 0 Then dVol = obj.StockItemInVol * dQty / obj.StockItemInQty
                 If dVol < 0 Then dVol = 0
                 ' Amounts are added to the detail: two calls of 2 pieces leave StockDtlQty at 4.
-                obja1.StockDtlQty = obja1.StockDtlQty + dQty
-                obja1.StockDtlWT = obja1.StockDtlWT + dWT
-                obja1.StockDtlVol = obja1.StockDtlVol + dVol
-                If obja1.SaveToDB() = True Then
+                objStockDtl.StockDtlQty = objStockDtl.StockDtlQty + dQty
+                objStockDtl.StockDtlWT = objStockDtl.StockDtlWT + dWT
+                objStockDtl.StockDtlVol = objStockDtl.StockDtlVol + dVol
+                If objStockDtl.SaveToDB() = True Then
                     '判断check
 
                     strSQL = "Select CarBillType From TrkCarBill Where TrkCarBillID=" & lMyTrkCarBillID
@@ -817,10 +817,10 @@ Partial Public Class TrkCarBill
                 strTmpA = strTmpA & " Or TrkStockItem.TrkStockItemID=" & lTrkStockItemID
             End If
             '2015-04-27
-            Dim strQty As Decimal = G_objService.SB_MyVal(G_objService.SB_SeperateGetItem(strQtys, i, ","))
+            Dim dItemQty As Decimal = G_objService.SB_MyVal(G_objService.SB_SeperateGetItem(strQtys, i, ","))
             ' Every position's quantity must be above zero, even where the ID at that position is
             ' skipped. One bad entry rejects the whole list before anything is written.
-            If strQty <= 0 Then
+            If dItemQty <= 0 Then
                 ErrorMessage = "数量不能为零!"
                 Return 0
             End If
@@ -1100,17 +1100,17 @@ Partial Public Class TrkCarBill
         strSQL2 = strSQL2 & " left join MTProvince as destprovince on SvcOrderPort.LoadProvinceNo   =destprovince .PROVINCENO"
         strSQL2 = strSQL2 & " left join MTPROVINCE AS DELIVERYPNO on SVCORDERPORT.DESTPROVINCENO = DELIVERYPNO.PROVINCENO where orderbillid='" & lMyOrderBillID & "'"
         rsA = G_objService.DB_ExecSelectSQL(strSQL2, False)
-        Dim aTmp As String = ""
+        Dim strLinerName As String = ""
         If rsA.EOF = False Then
             ' The route name is "<load province>-<destination province>": provinces A and B look
             ' up the liner named 'A-B'. Quotes are doubled for the literal.
-            aTmp = aTmp & "'" & Replace(rsA.Fields("begin").Value & "-" & rsA.Fields("end").Value, "'", "''") & "'"
+            strLinerName = strLinerName & "'" & Replace(rsA.Fields("begin").Value & "-" & rsA.Fields("end").Value, "'", "''") & "'"
         End If
 
         ' Only the first fee group that matches this liner and the bill's carrier is used. If none
         ' matches, the method returns False.
         strSQL = "select top 1 FeeGroupNo from MTFeeGroup "
-        strSQL = strSQL & "where LinerNo=(select LinerNo from MTLiner where LinerNameC=" & aTmp & ")"
+        strSQL = strSQL & "where LinerNo=(select LinerNo from MTLiner where LinerNameC=" & strLinerName & ")"
         strSQL = strSQL & "and MTFeeGroup.CustomerNo=(select TruckCarrierNo from TrkCarBill where TrkCarBillID='" & lMyTrkCarBillID & "')"
         rs = G_objService.DB_ExecSelectSQL(strSQL, False)
         If rs.EOF = False Then
@@ -1250,7 +1250,7 @@ Partial Public Class TrkCarBill
         Dim lCarTypeNo As Integer
         Dim strFeeGroupNo As String
 
-        Dim lTrkTrans_BillID As Integer
+        Dim lTransOrderBillID As Integer
         Dim dUnPrice As Decimal
         Dim dFeeAmount As Decimal
         Dim dSumFeeAmount As Decimal
@@ -1266,7 +1266,7 @@ Partial Public Class TrkCarBill
             Return False
         End If
 
-        Dim dt_Stock As DataTable = Nothing
+        Dim dt_Share As DataTable = Nothing
         strSQL = ""
         strSQL += vbCrLf & "Select "
         strSQL += vbCrLf & vbTab & "COUNT(*) Num"
@@ -1277,10 +1277,10 @@ Partial Public Class TrkCarBill
         ' on this bill with FeeTypeNo '386' is taken as an earlier share and stops this one.
         strSQL += vbCrLf & vbTab & "SvcAccount.CreditDebitType=0 And SvcAccount.FeeTypeNo='386' And SvcAccount.MakingPersonNo='System'   And TrkCarBillID=" & lMyTrkCarBillID
 
-        dt_Stock = G_objService.DB_ExecSelectSQLTable(strSQL, False)
-        If Not dt_Stock Is Nothing Then
-            If dt_Stock.Rows.Count > 0 Then
-                If dt_Stock.Rows(0)("Num") > 0 Then
+        dt_Share = G_objService.DB_ExecSelectSQLTable(strSQL, False)
+        If Not dt_Share Is Nothing Then
+            If dt_Share.Rows.Count > 0 Then
+                If dt_Share.Rows(0)("Num") > 0 Then
                     ErrorMessage = "已存在费用模板分摊，不可重复添加！"
                     Return False
                 End If
@@ -1383,7 +1383,7 @@ Partial Public Class TrkCarBill
                         dBillWT = 0
                         dPerTaxFee = 0
                         dTotalTaxFee = 0
-                        lTrkTrans_BillID = 0
+                        lTransOrderBillID = 0
 
                         strSQL = ""
                         Dim dt_TransBill As DataTable = Nothing
@@ -1400,10 +1400,9 @@ Partial Public Class TrkCarBill
                         If Not dt_TransBill Is Nothing Then
                             If dt_TransBill.Rows.Count > 0 Then
                                 For i1 = 0 To dt_TransBill.Rows.Count - 1
-                                    ' lTrkTrans_BillID holds the trans bill's OrderBillID. Each
-                                    ' share is filed against that order and tagged with this car
-                                    ' bill.
-                                    lTrkTrans_BillID = dt_TransBill.Rows(i1)("OrderBillID")
+                                    ' Each share is filed against the trans bill's order and tagged
+                                    ' with this car bill.
+                                    lTransOrderBillID = dt_TransBill.Rows(i1)("OrderBillID")
                                     ' dBillWT is this trans bill's share of the bill weight, and
                                     ' each share is rounded to two places. A fee of 100.00 over
                                     ' three trans bills of equal weight gives 33.33 to the first
@@ -1424,9 +1423,9 @@ Partial Public Class TrkCarBill
                                     fee.ClearData()
                                     fee.ObjStatus = SysObjStatusConstants.ObjStatusNew
 
-                                    fee.Obj_Fee.OrderBillID = lTrkTrans_BillID
+                                    fee.Obj_Fee.OrderBillID = lTransOrderBillID
                                     fee.Obj_Fee.TrkCarBillID = lMyTrkCarBillID
-                                    fee.Obj_Acc.OrderBillID = lTrkTrans_BillID
+                                    fee.Obj_Acc.OrderBillID = lTransOrderBillID
                                     fee.Obj_Acc.InnerType = 100
                                     fee.Obj_Acc.SectionNo = Me.G_objService.LG_GetParaStr(LGParaType.SecNo)
                                     fee.Obj_Acc.FeeObjectNo = strCustomerNo

@@ -383,10 +383,10 @@ Public Class TrkCarBill_Status
     ''' and for all departures. For stroke type 2 the destination city and area are put before it.
     ''' </summary>
     Public Sub MakeTrkTrance(lMyTrkCarBillID As Integer, strTraceAddress As String, ByVal lStrokeType As Integer)
-        Dim mTrkTrace As New TrkTrace
-        mTrkTrace.SetService(Me.G_objService)
+        Dim objTrkTrace As New TrkTrace
+        objTrkTrace.SetService(Me.G_objService)
         If Me.LoadFromDB(lMyTrkCarBillID) = True Then
-            mTrkTrace.ClearData(False)
+            objTrkTrace.ClearData(False)
             Dim strSQL As String = ""
             Dim rs As DataTable = Nothing
             strSQL = ""
@@ -411,7 +411,7 @@ Public Class TrkCarBill_Status
                 For i As Integer = 0 To rs.Rows.Count - 1
                     ' Cleared on each row so that no field from the previous order carries over
                     ' into this trace.
-                    mTrkTrace.ClearData(False)
+                    objTrkTrace.ClearData(False)
                     Select Case lStrokeType
                         Case 0 '到港
                             If Me.CarBillType = SysConst.SysCarBillType.CarBillCity Then
@@ -421,8 +421,8 @@ Public Class TrkCarBill_Status
                                     strTraceAddress = "短驳提货到站"
                                 End If
                             End If
-                            mTrkTrace.TraceAddress = strTraceAddress
-                            mTrkTrace.CurrOBLStatus = 2
+                            objTrkTrace.TraceAddress = strTraceAddress
+                            objTrkTrace.CurrOBLStatus = 2
                         Case 1 '发车
                             If Me.CarBillType = SysConst.SysCarBillType.CarBillCountry Then
                                 strTraceAddress = rs.Rows(i).Item("LoadCityNameC") & "干线发车"
@@ -434,17 +434,17 @@ Public Class TrkCarBill_Status
                                     strTraceAddress = rs.Rows(i).Item("LoadCityNameC") & " " & rs.Rows(i).Item("LoadAreaNameC") & "短驳提货发车"
                                 End If
                             End If
-                            mTrkTrace.TraceAddress = strTraceAddress
-                            mTrkTrace.CurrOBLStatus = 1
+                            objTrkTrace.TraceAddress = strTraceAddress
+                            objTrkTrace.CurrOBLStatus = 1
                         Case 2 '到货
-                            mTrkTrace.TraceAddress = rs.Rows(i).Item("DestCityNameC") & " " & rs.Rows(i).Item("DestAreaNameC") & strTraceAddress
-                            mTrkTrace.CurrOBLStatus = 3
+                            objTrkTrace.TraceAddress = rs.Rows(i).Item("DestCityNameC") & " " & rs.Rows(i).Item("DestAreaNameC") & strTraceAddress
+                            objTrkTrace.CurrOBLStatus = 3
                     End Select
-                    mTrkTrace.OrderBillID = rs.Rows(i).Item("OrderBillID")
-                    mTrkTrace.MakingDate = Now
-                    mTrkTrace.ShowDate = Now
-                    mTrkTrace.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
-                    mTrkTrace.SaveToDB()
+                    objTrkTrace.OrderBillID = rs.Rows(i).Item("OrderBillID")
+                    objTrkTrace.MakingDate = Now
+                    objTrkTrace.ShowDate = Now
+                    objTrkTrace.MakingPersonNo = Me.G_objService.LG_GetParaStr(SysConst.LGParaType.PerNo)
+                    objTrkTrace.SaveToDB()
                 Next
             End If
 
@@ -456,8 +456,8 @@ Public Class TrkCarBill_Status
         '提货入库  送货入库
         Dim strSQL As String = ""
         Dim rs As DataTable = Nothing
-        Dim xSvcStk As New TrkStock
-        xSvcStk.SetService(Me.G_objService)
+        Dim objTrkStock As New TrkStock
+        objTrkStock.SetService(Me.G_objService)
         Dim lTrkTransBillID As Integer = -1, lVANType As Integer = -1, FixDocIndex As Integer = -1, lOrderBillID As Integer = -1
         Dim AreaSite As String = ""
         Me.SetService(Me.G_objService)
@@ -492,21 +492,21 @@ Public Class TrkCarBill_Status
                     lOrderBillID = rs.Rows(i).Item("OrderBillID")
                     '团单自动入库
                     If lVANType = 3 Then
-                        xSvcStk.MakeStkInTransBill(AreaSite, 11, lTrkTransBillID)
+                        objTrkStock.MakeStkInTransBill(AreaSite, 11, lTrkTransBillID)
                     Else
                         If Me.CarBillType = SysConst.SysCarBillType.CarBillCountry Then
                             If FixDocIndex = 1 Then '杂订单为入库
-                                xSvcStk.MakeStkInTransBill(AreaSite, 13, lTrkTransBillID)
+                                objTrkStock.MakeStkInTransBill(AreaSite, 13, lTrkTransBillID)
                             Else
                                 If (Me.ReceiptType = 1) Then    '无收货单，货直接入库
-                                    xSvcStk.MakeStkInTransBill(AreaSite, 13, lTrkTransBillID)
+                                    objTrkStock.MakeStkInTransBill(AreaSite, 13, lTrkTransBillID)
                                 Else  '生成收货单，收货单入库，货站入库
-                                    xSvcStk.MakeStkInTransBill(AreaSite, 11, lTrkTransBillID)
+                                    objTrkStock.MakeStkInTransBill(AreaSite, 11, lTrkTransBillID)
                                 End If
                             End If
                         Else
                             If Me.CarBillOpType = 2 Then '送货入库
-                                xSvcStk.MakeStkInTransBill(AreaSite, 11, lTrkTransBillID)
+                                objTrkStock.MakeStkInTransBill(AreaSite, 11, lTrkTransBillID)
                             Else '提货入库
                                 If Me.LocLoadNo.Length > 0 Then
                                     AreaSite = Me.LocLoadNo
@@ -514,9 +514,9 @@ Public Class TrkCarBill_Status
                                     AreaSite = "001"
                                 End If
                                 If (Me.ReceiptType = 1) Then
-                                    xSvcStk.MakeStkInTransBill(AreaSite, 12, lTrkTransBillID)
+                                    objTrkStock.MakeStkInTransBill(AreaSite, 12, lTrkTransBillID)
                                 Else
-                                    xSvcStk.MakeStkInTransBill(AreaSite, 12, lTrkTransBillID)
+                                    objTrkStock.MakeStkInTransBill(AreaSite, 12, lTrkTransBillID)
                                 End If
                             End If
                         End If

@@ -13,9 +13,9 @@ Inherits AWTruckBase.TrkCargoItem
         Dim strSQL As String = ""
         Dim lSubStockItemID As Integer
         Dim rsMyRecordset As Recordset
-        Dim clsMy1 As TrkStockDetail
-        Dim clsMy2 As TrkStockItem
-        Dim clsMy3 As TrkStock
+        Dim objStockDtl As TrkStockDetail
+        Dim objStockItem As TrkStockItem
+        Dim objStock As TrkStock
 
         strSQL = "select TrkStockDetailID,TrkStockItemID,TrkStockID from TrkStockDetail where TrkCargoItemID =" & lMyTrkCargoItemID
         ' -1 means no detail was found, so the item delete and the total recompute are skipped.
@@ -23,21 +23,21 @@ Inherits AWTruckBase.TrkCargoItem
         Try
             rsMyRecordset = G_objService.DB_ExecSelectSQL(strSQL, False)
             If rsMyRecordset.EOF = False Then
-                clsMy1 = New TrkStockDetail
-                clsMy1.SetService(G_objService)
-                clsMy1.Delete(rsMyRecordset.Fields("TrkStockDetailID").Value)
+                objStockDtl = New TrkStockDetail
+                objStockDtl.SetService(G_objService)
+                objStockDtl.Delete(rsMyRecordset.Fields("TrkStockDetailID").Value)
                 lSubStockItemID = rsMyRecordset.Fields("TrkStockItemID").Value
             End If
             If lSubStockItemID > 0 Then
-                clsMy2 = New TrkStockItem
-                clsMy2.SetService(G_objService)
-                clsMy2.Delete(lSubStockItemID)
-                clsMy3 = New TrkStock
-                clsMy3.SetService(G_objService)
+                objStockItem = New TrkStockItem
+                objStockItem.SetService(G_objService)
+                objStockItem.Delete(lSubStockItemID)
+                objStock = New TrkStock
+                objStock.SetService(G_objService)
                 ' The recordset still sits on the row read before the deletes, so the stock ID is
                 ' still there. Totals are recomputed after the item delete so its quantities drop
                 ' out.
-                clsMy3.MakeTotal(rsMyRecordset.Fields("TrkStockID").Value)
+                objStock.MakeTotal(rsMyRecordset.Fields("TrkStockID").Value)
             End If
         Catch ex As Exception
             Return False
@@ -51,16 +51,16 @@ Inherits AWTruckBase.TrkCargoItem
     ''' so this object's fields stay as they were.
     ''' </summary>
     Public Sub MakeTotal(ByVal lMyTrkCargoItemID As Integer)
-        Dim ClsTTmp As TrkCargoItem
+        Dim objCargoItem As TrkCargoItem
         Dim strSQL As String
 
         If lMyTrkCargoItemID < 1 Then
             Exit Sub
         End If
-        ClsTTmp = New TrkCargoItem
-        ClsTTmp.SetService(G_objService)
+        objCargoItem = New TrkCargoItem
+        objCargoItem.SetService(G_objService)
         strSQL = ""
-        If ClsTTmp.LoadFromDB(lMyTrkCargoItemID) = True Then
+        If objCargoItem.LoadFromDB(lMyTrkCargoItemID) = True Then
             strSQL = "Update TrkCargoItem Set "
             ' Received counts out-quantities only at the customer wait-pick site, a system
             ' value. ISNULL turns "no rows" into 0 instead of NULL.
@@ -89,8 +89,8 @@ Inherits AWTruckBase.TrkCargoItem
         Dim rsTransItem As Recordset
         Dim strSQL As String
         Dim strLogs As String = ""
-        Dim clsTmp1 As TrkStockDetail
-        Dim clsTmp2 As TrkTransItem
+        Dim objStockDtl As TrkStockDetail
+        Dim objTransItem As TrkTransItem
 
         If LoadFromDB(lMyTrkCargoItemID) = True Then
             If lMyQty < 0 Then
@@ -163,28 +163,28 @@ Inherits AWTruckBase.TrkCargoItem
             ' If the save fails, execution falls through to the load error, and the stock and
             ' transport rows are left unchanged.
             If SaveToDB() = True Then
-                clsTmp1 = New TrkStockDetail
-                clsTmp1.SetService(G_objService)
+                objStockDtl = New TrkStockDetail
+                objStockDtl.SetService(G_objService)
                 If rsCheck.RecordCount > 0 Then rsCheck.MoveFirst()
                 Do Until rsCheck.EOF
-                    If clsTmp1.LoadFromDB(rsCheck.Fields("TrkStockDetailID").Value) = True Then
-                        clsTmp1.StockDtlQty = lMyQty
-                        clsTmp1.StockDtlWT = lMyWT
-                        clsTmp1.StockDtlVol = lMyVol
-                        clsTmp1.SaveToDB()
+                    If objStockDtl.LoadFromDB(rsCheck.Fields("TrkStockDetailID").Value) = True Then
+                        objStockDtl.StockDtlQty = lMyQty
+                        objStockDtl.StockDtlWT = lMyWT
+                        objStockDtl.StockDtlVol = lMyVol
+                        objStockDtl.SaveToDB()
                     End If
                     rsCheck.MoveNext()
                 Loop
 
-                clsTmp2 = New TrkTransItem
-                clsTmp2.SetService(G_objService)
+                objTransItem = New TrkTransItem
+                objTransItem.SetService(G_objService)
                 If rsTransItem.RecordCount > 0 Then rsTransItem.MoveFirst()
                 Do Until rsTransItem.EOF
-                    If clsTmp2.LoadFromDB(rsTransItem.Fields("TrkTransItemID").Value) = True Then
-                        clsTmp2.TransItemQty = lMyQty
-                        clsTmp2.TransItemWT = lMyWT
-                        clsTmp2.TransItemVol = lMyVol
-                        clsTmp2.SaveToDB()
+                    If objTransItem.LoadFromDB(rsTransItem.Fields("TrkTransItemID").Value) = True Then
+                        objTransItem.TransItemQty = lMyQty
+                        objTransItem.TransItemWT = lMyWT
+                        objTransItem.TransItemVol = lMyVol
+                        objTransItem.SaveToDB()
                     End If
                     rsTransItem.MoveNext()
                 Loop

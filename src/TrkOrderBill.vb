@@ -979,8 +979,8 @@ Public Class TrkOrderBill
 
         Dim strSql As String
         Dim oTable As DataTable
-        Dim M_OrderNodeSql As String
-        M_OrderNodeSql = "insert into SvcOrderNode (OrderBillID) values (" & lMyOrderBillID & ")"
+        Dim strNodeSql As String
+        strNodeSql = "insert into SvcOrderNode (OrderBillID) values (" & lMyOrderBillID & ")"
         strSql = "select OrderNodeID from SvcOrderNode where OrderBillID=" & lMyOrderBillID
 
         '添加更新结点
@@ -988,7 +988,7 @@ Public Class TrkOrderBill
         ' The node row is inserted before the status update, so it stays even if the update below
         ' fails. An order already holding a node row gets no second one from here.
         If oTable.Rows.Count < 1 Then
-            G_objService.DB_ExecUpdateSQL(M_OrderNodeSql)
+            G_objService.DB_ExecUpdateSQL(strNodeSql)
         End If
 
         ' The log entry and the operate stamp are written only after the status update reports
@@ -1100,8 +1100,8 @@ Public Class TrkOrderBill
     ''' returns False if any order failed, in which case ErrorMessage holds the last failure.
     ''' </summary>
     Public Function CancelOrderSpell(ByVal strMyOrderBillID As String) As Boolean
-        Dim bErr As Boolean
-        bErr = True
+        Dim bRet As Boolean
+        bRet = True
         Dim i As Integer
         Dim iMax As Integer
         Dim lMyOrderBillID As Integer
@@ -1110,10 +1110,10 @@ Public Class TrkOrderBill
             ' CInt throws on an item that is not a number, which ends the whole loop.
             lMyOrderBillID = CInt(G_objService.SB_SeperateGetItem(strMyOrderBillID, i, ","))
             If GenerateOrderBillFee(lMyOrderBillID) = False Then
-                bErr = False
+                bRet = False
             End If
         Next
-        Return bErr
+        Return bRet
     End Function
 
 End Class

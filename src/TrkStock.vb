@@ -633,7 +633,7 @@ Partial Public Class TrkStock
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function MakeStkInTransItemCancel(lMyStkTransItemID As Integer) As Boolean
-        Dim lStockQty As Decimal = 0
+        Dim dStockQty As Decimal = 0
         Dim strStockSiteNo As String = ""
         Dim lOrderBillID As Integer = -1
 
@@ -654,7 +654,7 @@ Partial Public Class TrkStock
                 strStockSiteNo = G_objService.SB_MyTrim(adoRst.Fields("StockSiteNo").Value)
                 ' The on-hand quantity comes from the first row only and is compared with the
                 ' arrived quantity after the site check.
-                lStockQty = G_objService.SB_MyVal(adoRst.Fields("StkQty").Value)
+                dStockQty = G_objService.SB_MyVal(adoRst.Fields("StkQty").Value)
                 lOrderBillID = G_objService.SB_MyVal(adoRst.Fields("OrderBillID").Value)
             Else
                 ErrorMessage = "未入库，不可操作！"
@@ -668,7 +668,7 @@ Partial Public Class TrkStock
                 adoRst.MoveNext()
             Loop
             ' Example: 6 arrived with 4 on hand means 2 have gone out, so the cancel is refused.
-            If objTrkTransItem.TransArriQty > lStockQty Then
+            If objTrkTransItem.TransArriQty > dStockQty Then
                 ErrorMessage = "货物已有出库，不可操作！"
                 Return False
             End If
@@ -965,8 +965,8 @@ Partial Public Class TrkStock
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function MakeStkInStockCancel(lMyStkStockID As Integer) As Boolean
-        Dim lTransBill As Integer = -1
-        Dim lSeftCount As Integer = 1
+        Dim lTransBillID As Integer = -1
+        Dim lTransBillCount As Integer = 1
         Dim lTransItemCount As Integer = 1
         Dim lTransItemID As Integer = -1
         Dim objTrkStock As New TrkStock
@@ -1001,7 +1001,7 @@ Partial Public Class TrkStock
                 ErrorMessage = "未入库，不可操作！"
                 Return False
             Else
-                lTransBill = G_objService.SB_MyVal(adoRst.Fields("TrkTransBillID").Value)
+                lTransBillID = G_objService.SB_MyVal(adoRst.Fields("TrkTransBillID").Value)
                 lTransItemID = G_objService.SB_MyVal(adoRst.Fields("TrkTransItemID").Value)
             End If
             Do While adoRst.EOF = False
@@ -1013,7 +1013,7 @@ Partial Public Class TrkStock
                 ' These counters start at 1 and grow for every row whose value differs from the
                 ' first row. They therefore count differing rows, not distinct bills, and any
                 ' value above 1 means mixed sources.
-                If G_objService.SB_MyVal(adoRst.Fields("TrkTransBillID").Value) <> lTransBill Then lSeftCount = lSeftCount + 1
+                If G_objService.SB_MyVal(adoRst.Fields("TrkTransBillID").Value) <> lTransBillID Then lTransBillCount = lTransBillCount + 1
                 If G_objService.SB_MyVal(adoRst.Fields("TrkTransItemID").Value) <> lTransItemID Then lTransItemCount = lTransItemCount + 1
                 adoRst.MoveNext()
             Loop
@@ -1021,12 +1021,12 @@ Partial Public Class TrkStock
             ' When the first row belongs to a transport bill, the whole cancel is handed to
             ' MakeStkInTransBillCancel. That method works over all trans items of the bill, not
             ' only this stock.
-            If lTransBill > 0 Then
-                If lSeftCount > 1 Then
+            If lTransBillID > 0 Then
+                If lTransBillCount > 1 Then
                     ErrorMessage = "多个运单入库，请从运单取消入库！"
                     Return False
                 Else
-                    Return MakeStkInTransBillCancel(lTransBill)
+                    Return MakeStkInTransBillCancel(lTransBillID)
                 End If
             Else
                 If lTransItemCount > 1 Then

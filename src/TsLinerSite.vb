@@ -31,14 +31,14 @@ Public Class TsLinerSite
         If MyBase.LoadFromDB(lMyLinerSiteID) = True Then
             Dim strMyLinerNo As String = Me.LinerNo
             Dim strMyUpdateSQL As String = ""
-            Dim nzcount As Integer = 0
+            Dim nSiteIdx As Integer = 0
             ' After the delete, the remaining stops are renumbered 1..n in their current order.
             ' For example, indices 1,2,4 become 1,2,3. This keeps MakeUp's idx-1 lookup working.
             If MyBase.Delete(lMyLinerSiteID) = True Then
                 Dim rsChk As ADODB.Recordset = Me.G_objService.DB_ExecSelectSQL("Select LinerSiteID From TsLinerSite Where LinerNo='" & Replace(strMyLinerNo, "'", "''") & "' Order By LinerSiteIdx")
                 While Not rsChk.EOF
-                    nzcount += 1
-                    strMyUpdateSQL &= "Update TsLinerSite Set LinerSiteIdx=" & nzcount & " Where LinerSiteID=" & rsChk.Fields("LinerSiteID").Value & ";"
+                    nSiteIdx += 1
+                    strMyUpdateSQL &= "Update TsLinerSite Set LinerSiteIdx=" & nSiteIdx & " Where LinerSiteID=" & rsChk.Fields("LinerSiteID").Value & ";"
                     rsChk.MoveNext()
                 End While
                 If strMyUpdateSQL.Length > 0 Then
